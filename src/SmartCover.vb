@@ -74,4 +74,40 @@ Partial Public Class SmartCover
     Public Property ServiceProviderWebSite() As String
 
     Public Property SmartAccWebSite() As String
+
+    ''' <summary>
+    ''' Copies the values that the main form put in SmartLicenseInfo at start.
+    ''' </summary>
+    Private Sub InitCoverInfo()
+        With SmartLicenseInfo.Instance()
+            ProductIsActivate = .ProductIsActivate
+            ProductRegisteredToCompanyName = .ProductRegisteredToCompanyName
+            ProductRegisteredToCompanyROC = .ProductRegisteredToCompanyROC
+            ProductSerialKey = .ProductSerialKey
+            ProductActivationDate = .ProductActivationDate
+            ProductExpiryDate = .ProductExpiryDate
+            ProductIsExpired = .ProductIsExpired
+            ProductLicenseType = .ProductLicenseType
+            ProductLicenseUserCount = .ProductLicenseUserCount
+            ProductIsBlock = .ProductIsBlock
+            ProductBlockFromDate = .ProductBlockFromDate
+            ProductBlockMessage = .ProductBlockMessage
+            ProductAllow_Business_Intelligence = .ICenter_Allow_Business_Intelligence
+
+            CoverIsSubscribe = .CoverIsSubscribe
+            CoverSerialKey = .CoverSerialKey
+            CoverActivateDate = .CoverActivationDate
+            CoverExpiryDate = .CoverExpiryDate
+            CoverDaysToExpire = .CoverDaysToExpire
+            CoverYearVersion = .CoverYearVersion
+
+            ServiceProviderName = .ServiceProviderName
+            ServiceProviderContactPerson = .ServiceProviderContactPerson
+            ServiceProviderTelephone = .ServiceProviderTelephone
+            ServiceProviderFax = .ServiceProviderFax
+            ServiceProviderEmail = .ServiceProviderEmail
+            ServiceProviderWebSite = .ServiceProviderWebSite
+            SmartAccWebSite = .SmartAccWebSite
+        End With
+    End Sub
 End Class

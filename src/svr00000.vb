@@ -372,6 +372,16 @@ Partial Public Class svr00000
         CloseApplication()
     End Sub
 
+    ''' <summary>
+    ''' The only way the server ends: closing is allowed, the tray icon goes and the application
+    ''' exits.
+    ''' </summary>
+    Private Sub CloseApplication()
+        FCanCloseApplication = True
+        nfiMain.Visible = False
+        Application.Exit()
+    End Sub
+
     Private Sub svr00000_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
 
         ' Ctrl+L reaches this handler only because KeyPreview is True, which lets the form see

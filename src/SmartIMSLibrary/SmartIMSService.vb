@@ -178,7 +178,7 @@ Public Class SmartIMSService
   End Function
 
   Public Function CheckEldeNixWebSite() As String Implements ISmartIMSService.CheckEldeNixWebSite
-    CheckEldeNixWebSite = SmartLicenseInfo.Instance().EldeNixWebSite
+    CheckEldeNixWebSite = SmartLicenseInfo.Instance().SmartAccWebSite
   End Function
   
 

@@ -1,5 +1,86 @@
 Namespace SmartIMSLibrary
 
+    ' The remote interfaces that the services implement and that the invokers and event sink
+    ' proxies cast to.
+    Public Interface ISmartIMSService
+        Function CheckLicense() As Integer
+        Function CheckLicenseUserCount() As Integer
+        Function CheckLicenseExpiryDate() As Date
+        Function CheckProductIsActivate() As Boolean
+        Function CheckProductRegisteredToCompanyName() As String
+        Function CheckProductRegisteredToCompanyROC() As String
+        Function CheckProductSerialKey() As String
+        Function CheckProductActivationDate() As Date
+        Function CheckProductExpiryDate() As Date
+        Function CheckProductIsExpired() As Boolean
+        Function CheckProductLicenseType() As String
+        Function CheckProductLicenseUserCount() As Integer
+        Function CheckProductIsBlock() As Boolean
+        Function CheckProductBlockFromDate() As Date
+        Function CheckProductBlockMessage() As String
+        Function CheckProductAllow_Business_Intelligence() As Boolean
+        Function CheckProductAllow_Promotion() As Boolean
+        Function CheckCoverIsSubscribe() As Boolean
+        Function CheckCoverSerialKey() As String
+        Function CheckCoverActivateDate() As Date
+        Function CheckCoverExpiryDate() As Date
+        Function CheckCoverDaysToExpire() As Integer
+        Function CheckCoverYearVersion() As Integer
+        Function CheckCoverDateIsValid() As Boolean
+        Function CheckServiceProviderName() As String
+        Function CheckServiceProviderContactPerson() As String
+        Function CheckServiceProviderTelephone() As String
+        Function CheckServiceProviderFax() As String
+        Function CheckServiceProviderEmail() As String
+        Function CheckServiceProviderWebSite() As String
+        Function CheckEldeNixWebSite() As String
+        Function CustomSQLGetData(ByVal aSQLText As String, ByVal aIncludeSchema As System.Boolean, ByVal aMaxRecords As System.Int32) As RemObjects.SDK.Types.Binary
+        Function CustomSQLExecuteCommand(ByVal aSQLText As String) As Int32
+        Function CompressDataToFile(ByVal SQL As String, ByVal FileName As String, ByVal ConnectionString As String) As Boolean
+        Function CompressDataToRecord(ByVal SQL As String, ByVal FileName As String, ByVal FileSource As String, ByVal ConnectionString As String) As Boolean
+        Sub SendRequestForApproval(ByVal strTransactionID As String)
+        Sub SendRespondForApproval(ByVal strTransactionID As String)
+        Function GetSessionUserList() As TUserInfo()
+        Function GetFileList() As TFileInfo()
+        Function DownloadFilePart(ByVal FileName As String, ByVal PartNo As Integer, ByVal PartSize As Integer) As RemObjects.SDK.Types.Binary
+        Function DownloadFile(ByVal FileName As String) As RemObjects.SDK.Types.Binary
+        Sub RemoveFile(ByVal FileName As String)
+        Function GetSystemVersion() As String
+    End Interface
+
+    Public Interface ISmartIMSChatService
+        Function Login(ByVal aUserID As String) As String
+        Sub Logout()
+        Sub SendMessage(ByVal aMessageText As String, ByVal aDestination As String)
+        Function GetLoggedUsers() As TUserInfo()
+    End Interface
+
+    Public Interface ISmartMultiDBLoginService
+        Function GetConnectionNames() As String()
+        Function GetDefaultConnectionName() As String
+        Function GetConnectionString(ByVal ConnectionName As String) As String
+    End Interface
+
+    Public Interface IHTTPChatEvents
+        Sub OnLogin(ByVal aUserInfo As TUserInfo)
+        Sub OnLogout(ByVal aUserID As String)
+        Sub OnSendMessage(ByVal aSenderUserID As String, ByVal aMessage As String, ByVal aIsPrivateMessage As Boolean)
+    End Interface
+
+    Public Interface IHTTPChatServerEvents
+        Sub OnMandatoryClose(ByVal aClientID As String, ByVal aReason As String)
+        Sub OnSystemShutdown(ByVal aShutdownDelay As Integer, ByVal aReason As String)
+    End Interface
+
+    Public Interface ISmartIMSApprovalEvents
+        Sub OnRequestApproval(ByVal aTransactionID As String, ByVal aApproverUserID As String)
+    End Interface
+
+    Public Interface ISmartIMSApprovalRespondEvents
+        Sub OnRespondApproval(ByVal aTransactionID As String, ByVal aRequestorID As String)
+    End Interface
+
+
     <System.Reflection.Obfuscation(Exclude:=True)> _
     <RemObjects.SDK.RemotableAttribute(ActivatorClass:=GetType(TFileInfo_Activator))> _
     Public Class TFileInfo
