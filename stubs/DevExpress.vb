@@ -427,7 +427,7 @@ Namespace DevExpress.XtraEditors
 End Namespace
 
 Namespace DevExpress.XtraTabbedMdi
-    ''' <summary>Shows the MDI children of its parent again whenever the parent is shown.</summary>
+    ''' <summary>Shows the MDI children of its parent again once the parent is shown.</summary>
     Public Class XtraTabbedMdiManager
         Inherits Component
         Implements ISupportInitialize
@@ -440,13 +440,18 @@ Namespace DevExpress.XtraTabbedMdi
             Set(ByVal value As Form)
                 If FMdiParent IsNot Nothing Then RemoveHandler FMdiParent.VisibleChanged, AddressOf OnParentVisibleChanged
                 FMdiParent = value
-                If FMdiParent IsNot Nothing Then AddHandler FMdiParent.VisibleChanged, AddressOf OnParentVisibleChanged
+                If FMdiParent Is Nothing Then Return
+                AddHandler FMdiParent.VisibleChanged, AddressOf OnParentVisibleChanged
+                If FMdiParent.IsHandleCreated Then FMdiParent.BeginInvoke(New MethodInvoker(AddressOf ShowChildren))
             End Set
         End Property
 
         Private Sub OnParentVisibleChanged(ByVal sender As Object, ByVal e As EventArgs)
-            If Not FMdiParent.Visible Then Return
-            For Each child As Form In FMdiParent.MdiChildren.Where(Function(f) f.Visible)
+            If FMdiParent.Visible Then FMdiParent.BeginInvoke(New MethodInvoker(AddressOf ShowChildren))
+        End Sub
+
+        Private Sub ShowChildren()
+            For Each child As Form In FMdiParent.MdiChildren
                 child.Hide()
                 child.Show()
             Next
