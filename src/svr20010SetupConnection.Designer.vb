@@ -148,8 +148,6 @@ Partial Class svr20010SetupConnection
         '
         'bsDetail
         '
-        Me.bsDetail.DataMember = "ConnectionDetail"
-        Me.bsDetail.DataSource = Me.dsMaster
         '
         'dsMaster
         '
@@ -292,8 +290,6 @@ Partial Class svr20010SetupConnection
         '
         'bsMaster
         '
-        Me.bsMaster.DataMember = "ConnectionMaster"
-        Me.bsMaster.DataSource = Me.dsMaster
         '
         'txtMaxPoolSize
         '
@@ -440,6 +436,13 @@ Partial Class svr20010SetupConnection
         Me.LayoutControlItem1.TextSize = New System.Drawing.Size(0, 0)
         Me.LayoutControlItem1.TextToControlDistance = 0
         Me.LayoutControlItem1.TextVisible = False
+        '
+        'bsDetail, bsMaster: bound once the tables of dsMaster have their names
+        '
+        Me.bsDetail.DataSource = Me.dsMaster
+        Me.bsDetail.DataMember = "ConnectionDetail"
+        Me.bsMaster.DataSource = Me.dsMaster
+        Me.bsMaster.DataMember = "ConnectionMaster"
         '
         'svr20010SetupConnection
         '

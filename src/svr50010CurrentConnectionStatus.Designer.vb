@@ -124,8 +124,6 @@ Partial Class svr50010CurrentConnectionStatus
         '
         'bsDetail
         '
-        Me.bsDetail.DataMember = "ConnectionDetail"
-        Me.bsDetail.DataSource = Me.dsMaster
         '
         'dsMaster
         '
@@ -265,8 +263,6 @@ Partial Class svr50010CurrentConnectionStatus
         '
         'bsMaster
         '
-        Me.bsMaster.DataMember = "ConnectionMaster"
-        Me.bsMaster.DataSource = Me.dsMaster
         '
         'txtWaitIntervalSeconds
         '
@@ -424,6 +420,13 @@ Partial Class svr50010CurrentConnectionStatus
         Me.LayoutControlItem9.TextSize = New System.Drawing.Size(0, 0)
         Me.LayoutControlItem9.TextToControlDistance = 0
         Me.LayoutControlItem9.TextVisible = False
+        '
+        'bsDetail, bsMaster: bound once the tables of dsMaster have their names
+        '
+        Me.bsDetail.DataSource = Me.dsMaster
+        Me.bsDetail.DataMember = "ConnectionDetail"
+        Me.bsMaster.DataSource = Me.dsMaster
+        Me.bsMaster.DataMember = "ConnectionMaster"
         '
         'svr50010CurrentConnectionStatus
         '

@@ -94,13 +94,7 @@ Namespace RemObjects.DataAbstract
         End Sub
 
         Private Sub WriteString(ByVal aValue As String)
-            If aValue Is Nothing Then
-                FWriter.Write(-1)
-            Else
-                Dim bytes As Byte() = Encoding.UTF8.GetBytes(aValue)
-                FWriter.Write(bytes.Length)
-                FWriter.Write(bytes)
-            End If
+            BinMessage.WriteString(FWriter, aValue)
         End Sub
 
         Public Sub FinalizeStreamer()

@@ -182,12 +182,17 @@ Namespace RemObjects.SDK
         End Function
 
         Private Sub WriteString(ByVal aValue As String)
+            WriteString(FWriter, aValue)
+        End Sub
+
+        ''' <summary>An Int32 byte count then the UTF-8 bytes, -1 for Nothing.</summary>
+        Public Shared Sub WriteString(ByVal aWriter As BinaryWriter, ByVal aValue As String)
             If aValue Is Nothing Then
-                FWriter.Write(-1)
+                aWriter.Write(-1)
             Else
                 Dim bytes As Byte() = Encoding.UTF8.GetBytes(aValue)
-                FWriter.Write(bytes.Length)
-                FWriter.Write(bytes)
+                aWriter.Write(bytes.Length)
+                aWriter.Write(bytes)
             End If
         End Sub
 

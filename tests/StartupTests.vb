@@ -63,6 +63,8 @@ Public Class StartupTests
             Assert.Equal("SQLite", detail.Rows(0)("ConnectionType"))
             Assert.Equal(10, statusForm.dsMaster.Tables("ConnectionMaster").Rows(0)("MaxPoolSize"))
             Assert.Equal(1, statusForm.gvMaster.DataRowCount)
+            Assert.Equal("SmartIBank", statusForm.grdMaster.Rows(0).Cells("Name").Value)
+            Assert.Equal("Wait", statusForm.txtPoolingBehavior.Text)
         End Using
     End Sub
 End Class
