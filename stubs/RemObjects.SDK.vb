@@ -604,7 +604,15 @@ Namespace RemObjects.SDK.Server
     ''' <summary>The types of the loaded assemblies, where services and proxies are looked up.</summary>
     Public NotInheritable Class ServiceTypes
         Public Shared Function All() As IEnumerable(Of Type)
-            Return AppDomain.CurrentDomain.GetAssemblies().Where(Function(a) Not a.IsDynamic AndAlso Not a.GlobalAssemblyCache).SelectMany(Function(a) a.GetTypes())
+            Return AppDomain.CurrentDomain.GetAssemblies().Where(Function(a) Not a.IsDynamic AndAlso Not a.GlobalAssemblyCache).SelectMany(AddressOf LoadableTypes)
+        End Function
+
+        Private Shared Function LoadableTypes(ByVal aAssembly As Assembly) As IEnumerable(Of Type)
+            Try
+                Return aAssembly.GetTypes()
+            Catch ex As ReflectionTypeLoadException
+                Return ex.Types.Where(Function(t) t IsNot Nothing)
+            End Try
         End Function
     End Class
 
