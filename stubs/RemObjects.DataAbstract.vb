@@ -11,7 +11,8 @@
 '   then each row as a byte 1 and its values as strings (-1 for null); a byte 0 ends the rows.
 ' - MultiDbLoginServiceV5, on the wire of BinMessage: Login(aUserID, aPassword, aConnectionName:
 '   strings) raises ExecuteLogin and answers LoginSuccessful (Boolean) and the UserInfo (a complex
-'   type: UserID, SessionID); Logout raises ExecuteLogout and answers nothing.
+'   type: UserID, SessionID); Logout raises ExecuteLogout and answers nothing;
+'   GetConnectionNames answers an array of strings, GetDefaultConnectionName a string.
 
 Imports System.Data.Common
 Imports System.IO
@@ -392,6 +393,22 @@ Namespace RemObjects.DataAbstract.Server
             __Message.InitializeResponseMessage(__ServerChannelInfo, "DataAbstract", __Message.InterfaceName, "LoginResponse")
             __Message.WriteBoolean("Result", Result)
             __Message.Write("aUserInfo", aUserInfo, GetType(UserInfo), StreamingFormat.Default)
+            __Message.FinalizeMessage()
+            __oResponseOptions = ResponseOptions.roDefault
+        End Sub
+
+        Public Shared Sub Invoke_GetConnectionNames(ByVal __Instance As IROService, ByVal __Message As IMessage, ByVal __ServerChannelInfo As IServerChannelInfo, ByRef __oResponseOptions As ResponseOptions)
+            Dim Result As String() = CType(__Instance, Object).GetConnectionNames()
+            __Message.InitializeResponseMessage(__ServerChannelInfo, "DataAbstract", __Message.InterfaceName, "GetConnectionNamesResponse")
+            __Message.Write("Result", Result, GetType(String()), StreamingFormat.Default)
+            __Message.FinalizeMessage()
+            __oResponseOptions = ResponseOptions.roDefault
+        End Sub
+
+        Public Shared Sub Invoke_GetDefaultConnectionName(ByVal __Instance As IROService, ByVal __Message As IMessage, ByVal __ServerChannelInfo As IServerChannelInfo, ByRef __oResponseOptions As ResponseOptions)
+            Dim Result As String = CType(__Instance, Object).GetDefaultConnectionName()
+            __Message.InitializeResponseMessage(__ServerChannelInfo, "DataAbstract", __Message.InterfaceName, "GetDefaultConnectionNameResponse")
+            __Message.WriteUtf8String("Result", Result)
             __Message.FinalizeMessage()
             __oResponseOptions = ResponseOptions.roDefault
         End Sub

@@ -1,30 +1,15 @@
-Imports System.Net
-Imports System.Net.Sockets
-Imports RemObjects.SDK
 Imports RemObjects.SDK.Server
 
-''' <summary>Remote calls over HTTP to a channel set up as the main form's designer sets it up.</summary>
+''' <summary>Remote calls over HTTP: chat, errors, sessions, events.</summary>
 Public Class RemoteCallTests
     Implements IDisposable
 
-    Private ReadOnly FChannel As New IpHttpServerChannel()
-    Private ReadOnly FSessionManager As New MemorySessionManager()
-    Private ReadOnly FPort As Integer
-
-    Public Sub New()
-        Dim probe As New TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        FPort = CType(probe.LocalEndpoint, IPEndPoint).Port
-        probe.Stop()
-        ' The services live in the program's assembly, which the running server has loaded.
-        Assert.NotNull(GetType(svr00000).Assembly)
-        FChannel.Dispatchers.Add(New MessageDispatcher("bin", New BinMessage()))
-        FChannel.Port = FPort
-        FChannel.Open()
-    End Sub
+    Private ReadOnly FServer As New TestServer()
+    Private ReadOnly FSessionManager As MemorySessionManager = FServer.SessionManager
+    Private ReadOnly FPort As Integer = FServer.Port
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        FChannel.Close()
+        FServer.Dispose()
     End Sub
 
     Private Function ReadUsers(ByVal aResponse As RemoteClient.Response) As List(Of String)

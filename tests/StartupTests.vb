@@ -8,13 +8,9 @@ Public Class StartupTests
     Implements IDisposable
 
     Private ReadOnly FDataFile As String = Path.GetTempFileName()
-    Private ReadOnly FPort As Integer
+    Private ReadOnly FPort As Integer = TestServer.FreePort()
 
     Public Sub New()
-        Dim probe As New TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        FPort = CType(probe.LocalEndpoint, IPEndPoint).Port
-        probe.Stop()
         File.WriteAllText(FDataFile, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SmartIBankServer.dat")).Replace("<ServerPort>8000<", "<ServerPort>" & FPort & "<"))
         SmartServerEmbeddedDB.Instance().DatasetFile = FDataFile
     End Sub
