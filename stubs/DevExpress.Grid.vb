@@ -170,6 +170,7 @@ Namespace DevExpress.XtraGrid
 
         Public Sub New()
             AutoGenerateColumns = False
+            AllowUserToAddRows = False
             AllowUserToDeleteRows = False
         End Sub
 
@@ -198,6 +199,8 @@ Namespace DevExpress.XtraGrid
                 Dim checkEdit = TryCast(column.ColumnEdit, XtraEditors.Repository.RepositoryItemCheckEdit)
                 If checkEdit IsNot Nothing Then
                     gridColumn = New DataGridViewCheckBoxColumn() With {.TrueValue = checkEdit.ValueChecked, .FalseValue = checkEdit.ValueUnchecked}
+                ElseIf TypeOf column.ColumnEdit Is XtraEditors.Repository.RepositoryItemButtonEdit Then
+                    gridColumn = New DataGridViewButtonColumn() With {.Tag = column.ColumnEdit}
                 Else
                     gridColumn = New DataGridViewTextBoxColumn()
                 End If
@@ -208,14 +211,49 @@ Namespace DevExpress.XtraGrid
                 Columns.Add(gridColumn)
             Next
             Me.ReadOnly = Not view.OptionsBehavior.Editable
-            AllowUserToAddRows = view.OptionsBehavior.Editable AndAlso view.OptionsBehavior.AllowAddRows <> Utils.DefaultBoolean.[False]
             AllowUserToDeleteRows = UseEmbeddedNavigator AndAlso view.OptionsBehavior.Editable AndAlso EmbeddedNavigator.Buttons.Remove.Visible
         End Sub
 
-        Protected Overrides Sub OnUserAddedRow(ByVal e As DataGridViewRowEventArgs)
-            MyBase.OnUserAddedRow(e)
+        ''' <summary>A button cell raises its repository item's ButtonClick for the focused row.</summary>
+        Protected Overrides Sub OnCellContentClick(ByVal e As DataGridViewCellEventArgs)
+            MyBase.OnCellContentClick(e)
+            Dim buttonEdit = If(e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0, TryCast(Columns(e.ColumnIndex).Tag, XtraEditors.Repository.RepositoryItemButtonEdit), Nothing)
+            If buttonEdit Is Nothing Then Return
+            CurrentCell = Rows(e.RowIndex).Cells(e.ColumnIndex)
+            buttonEdit.PerformClick(Me, buttonEdit.Buttons.FirstOrDefault())
+        End Sub
+
+        ''' <summary>Draws a check cell checked when its value is the column's ValueChecked.</summary>
+        Protected Overrides Sub OnCellPainting(ByVal e As DataGridViewCellPaintingEventArgs)
+            MyBase.OnCellPainting(e)
+            Dim checkColumn = If(e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0, TryCast(Columns(e.ColumnIndex), DataGridViewCheckBoxColumn), Nothing)
+            If checkColumn Is Nothing OrElse e.Handled Then Return
+            e.PaintBackground(e.ClipBounds, True)
+            Dim bChecked As Boolean = String.Equals(Convert.ToString(e.Value), Convert.ToString(checkColumn.TrueValue), StringComparison.OrdinalIgnoreCase)
+            ControlPaint.DrawCheckBox(e.Graphics, e.CellBounds.X + (e.CellBounds.Width - 13) \ 2, e.CellBounds.Y + (e.CellBounds.Height - 13) \ 2, 13, 13, If(bChecked, ButtonState.Checked, ButtonState.Normal))
+            e.Handled = True
+        End Sub
+
+        ''' <summary>The embedded navigator: a bar of add, delete and move buttons under the rows.</summary>
+        Protected Overrides Sub OnHandleCreated(ByVal e As EventArgs)
+            MyBase.OnHandleCreated(e)
+            Dim source = TryCast(DataSource, BindingSource)
+            If Not UseEmbeddedNavigator OrElse source Is Nothing Then Return
+            Dim navigator As New BindingNavigator(source) With {.Dock = DockStyle.Bottom}
+            Dim view As Views.Base.BaseView = MainView
+            Dim bAppend As Boolean = EmbeddedNavigator.Buttons.Append.Visible AndAlso view.OptionsBehavior.Editable AndAlso view.OptionsBehavior.AllowAddRows <> Utils.DefaultBoolean.[False]
+            navigator.AddNewItem.Visible = bAppend
+            navigator.DeleteItem.Visible = EmbeddedNavigator.Buttons.Remove.Visible AndAlso Not [ReadOnly]
+            If bAppend Then AddHandler navigator.AddNewItem.Click, Sub() RaiseInitNewRow()
+            Controls.Add(navigator)
+        End Sub
+
+        ''' <summary>Focuses the row that the navigator appended, then lets the view fill it.</summary>
+        Private Sub RaiseInitNewRow()
+            Dim list = CType(BindingContext(DataSource, DataMember), CurrencyManager)
+            list.Position = list.Count - 1
             Dim gridView = TryCast(MainView, Views.Grid.GridView)
-            If gridView IsNot Nothing Then gridView.RaiseInitNewRow(e.Row.Index - 1)
+            If gridView IsNot Nothing Then gridView.RaiseInitNewRow(list.Position)
         End Sub
     End Class
 End Namespace

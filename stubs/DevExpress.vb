@@ -447,10 +447,11 @@ Namespace DevExpress.XtraTabbedMdi
         End Property
 
         Private Sub OnParentVisibleChanged(ByVal sender As Object, ByVal e As EventArgs)
-            If FMdiParent.Visible Then FMdiParent.BeginInvoke(New MethodInvoker(AddressOf ShowChildren))
+            If FMdiParent.Visible AndAlso Not FMdiParent.Disposing AndAlso Not FMdiParent.IsDisposed Then FMdiParent.BeginInvoke(New MethodInvoker(AddressOf ShowChildren))
         End Sub
 
         Private Sub ShowChildren()
+            If FMdiParent.IsDisposed Then Return
             For Each child As Form In FMdiParent.MdiChildren
                 child.Hide()
                 child.Show()
