@@ -113,7 +113,7 @@ Public Class SmartLib
     Public Shared Function GetGridViewLayoutData(ByVal grdView As GridView) As Byte()
         Using stream As MemoryStream = New MemoryStream()
             grdView.SaveLayoutToStream(stream)
-            Return stream.GetBuffer()
+            Return stream.ToArray()
         End Using
     End Function
 
@@ -138,7 +138,7 @@ Public Class SmartLib
     Public Shared Function GetCardViewLayoutData(ByVal crdView As CardView) As Byte()
         Using stream As MemoryStream = New MemoryStream()
             crdView.SaveLayoutToStream(stream)
-            Return stream.GetBuffer()
+            Return stream.ToArray()
         End Using
     End Function
 
@@ -162,7 +162,7 @@ Public Class SmartLib
     Public Shared Function GetLayoutViewLayoutData(ByVal lyView As LayoutView) As Byte()
         Using stream As MemoryStream = New MemoryStream()
             lyView.SaveLayoutToStream(stream)
-            Return stream.GetBuffer()
+            Return stream.ToArray()
         End Using
     End Function
 
