@@ -161,19 +161,48 @@ Public Class MainFormTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub CheckUpdatesStartsTheSavedUpdaterWithTheProgramCommand()
-        Dim updater As String = Path.Combine(ProgramFiles.Folder, "SmartUpdater.exe")
-        Dim record As String = Path.Combine(ProgramFiles.Folder, "SmartUpdater.args")
-        File.Delete(record)
-        SmartServerEmbeddedDB.Instance().UpdateSmartUpdaterPath(updater)
-        FMainForm.biCheckUpdates.PerformClick()
+    Private Shared ReadOnly UpdaterRecord As String = Path.Combine(ProgramFiles.Folder, "SmartUpdater.args")
+
+    Private Shared Function UpdaterCommandLine() As String
         For i As Integer = 1 To 100
-            If File.Exists(record) Then Exit For
+            If File.Exists(UpdaterRecord) Then Return File.ReadAllText(UpdaterRecord)
             Threading.Thread.Sleep(100)
         Next
-        Assert.Equal(SmartUpdaterInfo.Instance().getProgramCommand(), File.ReadAllText(record))
-        Assert.StartsWith("ProgramName=iBankServerSocket;ProgramVersion=2015.1;ProgramBuild=0001;ProgramPath=", File.ReadAllText(record))
+        Return Nothing
+    End Function
+
+    ''' <summary>Types a file's path into the open file dialog and opens it.</summary>
+    Private Shared Function ChooseFile(ByVal strFileName As String) As Action(Of Form)
+        Return Sub(f)
+                   Dim controls As IEnumerable(Of Control) = f.Controls.Cast(Of Control)()
+                   controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = strFileName
+                   controls.OfType(Of Button)().First(Function(b) b.Text = "Open").PerformClick()
+               End Sub
+    End Function
+
+    <Fact>
+    Public Sub CheckUpdatesAsksForTheUpdaterWhenNoneIsSaved()
+        File.Delete(UpdaterRecord)
+        Using answers As New Dialogs(ChooseFile(Path.Combine(ProgramFiles.Folder, "SmartIBank.exe")), DialogResult.OK)
+            FMainForm.biCheckUpdates.PerformClick()
+            Assert.Equal({"Select Smart Updater", "Error"}, answers.Captions)
+        End Using
+        Assert.Equal("", SmartServerEmbeddedDB.Instance().retrieveSmartUpdaterPath())
+        Dim updater As String = Path.Combine(ProgramFiles.Folder, "SmartUpdater.exe")
+        Using answers As New Dialogs(ChooseFile(updater))
+            FMainForm.biCheckUpdates.PerformClick()
+        End Using
+        Assert.Equal(updater, SmartServerEmbeddedDB.Instance().retrieveSmartUpdaterPath())
+        Assert.Equal(SmartUpdaterInfo.Instance().getProgramCommand(), UpdaterCommandLine())
+    End Sub
+
+    <Fact>
+    Public Sub CheckUpdatesStartsTheSavedUpdaterWithTheProgramCommand()
+        File.Delete(UpdaterRecord)
+        SmartServerEmbeddedDB.Instance().UpdateSmartUpdaterPath(Path.Combine(ProgramFiles.Folder, "SmartUpdater.exe"))
+        FMainForm.biCheckUpdates.PerformClick()
+        Assert.StartsWith("ProgramName=iBankServerSocket;ProgramVersion=2015.1;ProgramBuild=0001;ProgramPath=", UpdaterCommandLine())
+        Assert.Equal(SmartUpdaterInfo.Instance().getProgramCommand(), UpdaterCommandLine())
     End Sub
 
     <Fact>
