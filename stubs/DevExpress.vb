@@ -304,35 +304,25 @@ Namespace DevExpress.XtraEditors
         End Sub
     End Class
 
-    Public Class ButtonEdit
+    ''' <summary>A text edit whose Properties are of the given kind.</summary>
+    Public Class TextEdit(Of TProperties As {Repository.RepositoryItemTextEdit, New})
         Inherits TextEdit
         Protected Overrides Function CreateProperties() As Repository.RepositoryItemTextEdit
-            Return New Repository.RepositoryItemButtonEdit
+            Return New TProperties
         End Function
+        Public Shadows ReadOnly Property Properties As TProperties
+            Get
+                Return CType(MyBase.Properties, TProperties)
+            End Get
+        End Property
     End Class
 
     Public Class SpinEdit
-        Inherits TextEdit
-        Protected Overrides Function CreateProperties() As Repository.RepositoryItemTextEdit
-            Return New Repository.RepositoryItemSpinEdit
-        End Function
-        Public Shadows ReadOnly Property Properties As Repository.RepositoryItemSpinEdit
-            Get
-                Return CType(MyBase.Properties, Repository.RepositoryItemSpinEdit)
-            End Get
-        End Property
+        Inherits TextEdit(Of Repository.RepositoryItemSpinEdit)
     End Class
 
     Public Class DateEdit
-        Inherits TextEdit
-        Protected Overrides Function CreateProperties() As Repository.RepositoryItemTextEdit
-            Return New Repository.RepositoryItemDateEdit
-        End Function
-        Public Shadows ReadOnly Property Properties As Repository.RepositoryItemDateEdit
-            Get
-                Return CType(MyBase.Properties, Repository.RepositoryItemDateEdit)
-            End Get
-        End Property
+        Inherits TextEdit(Of Repository.RepositoryItemDateEdit)
         Protected Overrides Function FormatEditValue(ByVal value As Object) As String
             If TypeOf value Is Date Then Return CDate(value).ToShortDateString()
             Return MyBase.FormatEditValue(value)
@@ -351,22 +341,11 @@ Namespace DevExpress.XtraEditors
     End Class
 
     Public Class MemoExEdit
-        Inherits TextEdit
-        Protected Overrides Function CreateProperties() As Repository.RepositoryItemTextEdit
-            Return New Repository.RepositoryItemMemoExEdit
-        End Function
-        Public Shadows ReadOnly Property Properties As Repository.RepositoryItemMemoExEdit
-            Get
-                Return CType(MyBase.Properties, Repository.RepositoryItemMemoExEdit)
-            End Get
-        End Property
+        Inherits TextEdit(Of Repository.RepositoryItemMemoExEdit)
     End Class
 
     Public Class HyperLinkEdit
-        Inherits TextEdit
-        Protected Overrides Function CreateProperties() As Repository.RepositoryItemTextEdit
-            Return New Repository.RepositoryItemHyperLinkEdit
-        End Function
+        Inherits TextEdit(Of Repository.RepositoryItemHyperLinkEdit)
     End Class
 
     ''' <summary>A check box whose EditValue is the ValueChecked or ValueUnchecked of its Properties.</summary>
