@@ -1,4 +1,6 @@
 Imports System.Data.Common
+Imports System.IO.Compression
+Imports System.Text
 Imports RemObjects.DataAbstract.Server
 
 ''' <summary>Logins and SmartIMSService calls over HTTP, on a SQLite database made by the stubs' script.</summary>
@@ -166,5 +168,57 @@ Public Class DataAbstractTests
         Assert.True(File.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "outside.txt")))
         client.Call("SmartIMSService", "RemoveFile", "sync.bin")
         Assert.False(File.Exists(Path.Combine(FDataSync, "sync.bin")))
+    End Sub
+
+    ''' <summary>Starts the SQL Server stand-in over this test's database; gives its connection string.</summary>
+    Private Function StartSqlServer(ByRef aServer As Process) As String
+        Dim port As Integer = TestServer.FreePort()
+        Dim database As String = FConnectionString.Substring("Data Source=".Length)
+        aServer = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" {1} ""{2}""", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SqlServer.exe"), port, database)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        aServer.StandardOutput.ReadLine()
+        Return String.Format("Data Source=127.0.0.1,{0};User ID=sa;Password=sa;Encrypt=false", port)
+    End Function
+
+    <Fact>
+    Public Sub CompressDataToFileZipsTheRowsIntoDataSync()
+        Dim sqlServer As Process = Nothing
+        Dim strConnection As String = StartSqlServer(sqlServer)
+        Try
+            Dim client As RemoteClient = Login("ben", "secret2")
+            File.Delete(Path.Combine(FDataSync, "users.zip"))
+            Assert.True(client.Call("SmartIMSService", "CompressDataToFile", "SELECT AcUserID, FailLimit FROM AcUser", "users", strConnection).Reader.ReadBoolean())
+            Assert.False(File.Exists(Path.Combine(FDataSync, "users.xml")))
+            Using zip As ZipArchive = ZipFile.OpenRead(Path.Combine(FDataSync, "users.zip")), reader As New StreamReader(zip.GetEntry("users.xml").Open())
+                Dim xml As String = reader.ReadToEnd()
+                Assert.Contains("<xs:schema", xml)
+                Assert.Contains("<AcUserID>amy</AcUserID>", xml)
+            End Using
+            Dim list As RemoteClient.Response = client.Call("SmartIMSService", "GetFileList")
+            Assert.Contains("users.zip", Encoding.UTF8.GetString(list.Body))
+            Dim download As RemoteClient.Response = client.Call("SmartIMSService", "DownloadFile", "users.zip")
+            Assert.Equal(File.ReadAllBytes(Path.Combine(FDataSync, "users.zip")), download.Reader.ReadBytes(download.Reader.ReadInt32()))
+        Finally
+            sqlServer.Kill()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CompressDataToRecordInsertsTheGzippedRows()
+        Dim sqlServer As Process = Nothing
+        Dim strConnection As String = StartSqlServer(sqlServer)
+        Try
+            Dim client As RemoteClient = Login("ben", "secret2")
+            Assert.True(client.Call("SmartIMSService", "CompressDataToRecord", "SELECT AcUserID FROM AcUser", "users", "POS", strConnection).Reader.ReadBoolean())
+            Assert.Equal("users|POS", Execute("SELECT FileName || '|' || FileSource FROM AcFileCompressed"))
+            Dim compressed As Byte() = CType(Execute("SELECT FileCompressed FROM AcFileCompressed"), Byte())
+            Using unzip As New StreamReader(New GZipStream(New MemoryStream(compressed), CompressionMode.Decompress))
+                Dim form As SerializeFileForm = GenericXmlSerializer.DeserializeObject(Of SerializeFileForm)(unzip.ReadToEnd())
+                Assert.Equal({"amy", "ben"}, form.RemoteDataset.Tables("UserData").Rows.Cast(Of DataRow)().Select(Function(r) r("AcUserID")))
+            End Using
+            Dim unreachable As String = String.Format("Data Source=127.0.0.1,{0};User ID=sa;Password=sa;Connect Timeout=2", TestServer.FreePort())
+            Assert.False(client.Call("SmartIMSService", "CompressDataToRecord", "SELECT AcUserID FROM AcUser", "users", "POS", unreachable).Reader.ReadBoolean())
+        Finally
+            sqlServer.Kill()
+        End Try
     End Sub
 End Class
