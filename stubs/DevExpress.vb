@@ -91,18 +91,16 @@ End Namespace
 
 Namespace DevExpress.Skins
     Public NotInheritable Class SkinManager
-        Public Shared Property FormSkinsEnabled As Boolean
+        ''' <summary>Forms keep the Windows Forms look; there are no skins to draw.</summary>
         Public Shared Sub EnableFormSkins()
-            FormSkinsEnabled = True
         End Sub
     End Class
 End Namespace
 
 Namespace DevExpress.UserSkins
     Public NotInheritable Class BonusSkins
-        Public Shared Property Registered As Boolean
+        ''' <summary>Skins are only names kept by the look-and-feel; there is nothing to register.</summary>
         Public Shared Sub Register()
-            Registered = True
         End Sub
     End Class
 End Namespace

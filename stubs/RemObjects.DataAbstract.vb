@@ -213,9 +213,8 @@ Namespace RemObjects.DataAbstract.Server
     End Class
 
     Public NotInheritable Class Configuration
-        Public Shared Property Loaded As Boolean
+        ''' <summary>The drivers are the ADO.NET providers of DbProviderFactories; nothing to load.</summary>
         Public Shared Sub Load()
-            Loaded = True
         End Sub
     End Class
 
