@@ -11,6 +11,7 @@ Namespace ComponentSoft.Compression
 
         ''' <summary>Starts a new zip file, replacing any file of that name.</summary>
         Public Sub Create(ByVal strFileName As String)
+            File.Delete(strFileName)
             FArchive = ZipFile.Open(strFileName, ZipArchiveMode.Create)
         End Sub
 

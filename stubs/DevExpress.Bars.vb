@@ -12,12 +12,6 @@ Namespace DevExpress.XtraBars
 
     Public Class ItemClickEventArgs
         Inherits EventArgs
-        Public Sub New(ByVal aItem As BarItem, ByVal aLink As Object)
-            Item = aItem
-            Link = aLink
-        End Sub
-        Public ReadOnly Property Item As BarItem
-        Public ReadOnly Property Link As Object
     End Class
 
     Public Delegate Sub ItemClickEventHandler(ByVal sender As Object, ByVal e As ItemClickEventArgs)
@@ -66,7 +60,7 @@ Namespace DevExpress.XtraBars
         End Property
 
         Public Sub PerformClick()
-            If FEnabled Then RaiseEvent ItemClick(Me, New ItemClickEventArgs(Me, Nothing))
+            If FEnabled Then RaiseEvent ItemClick(Me, New ItemClickEventArgs())
         End Sub
 
         Protected Overridable Sub UpdateToolItems()

@@ -114,10 +114,6 @@ End Namespace
 Namespace DevExpress.XtraGrid.Views.Grid
     Public Class InitNewRowEventArgs
         Inherits EventArgs
-        Public Sub New(ByVal aRowHandle As Integer)
-            RowHandle = aRowHandle
-        End Sub
-        Public ReadOnly Property RowHandle As Integer
     End Class
 
     Public Delegate Sub InitNewRowEventHandler(ByVal sender As Object, ByVal e As InitNewRowEventArgs)
@@ -125,8 +121,8 @@ Namespace DevExpress.XtraGrid.Views.Grid
     Public Class GridView
         Inherits Base.BaseView
         Public Event InitNewRow As InitNewRowEventHandler
-        Friend Sub RaiseInitNewRow(ByVal aRowHandle As Integer)
-            RaiseEvent InitNewRow(Me, New InitNewRowEventArgs(aRowHandle))
+        Friend Sub RaiseInitNewRow()
+            RaiseEvent InitNewRow(Me, New InitNewRowEventArgs())
         End Sub
     End Class
 End Namespace
@@ -220,7 +216,7 @@ Namespace DevExpress.XtraGrid
             Dim buttonEdit = If(e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0, TryCast(Columns(e.ColumnIndex).Tag, XtraEditors.Repository.RepositoryItemButtonEdit), Nothing)
             If buttonEdit Is Nothing Then Return
             CurrentCell = Rows(e.RowIndex).Cells(e.ColumnIndex)
-            buttonEdit.PerformClick(Me, buttonEdit.Buttons.FirstOrDefault())
+            buttonEdit.PerformClick(Me)
         End Sub
 
         ''' <summary>Draws a check cell checked when its value is the column's ValueChecked.</summary>
@@ -253,7 +249,7 @@ Namespace DevExpress.XtraGrid
             Dim list = CType(BindingContext(DataSource, DataMember), CurrencyManager)
             list.Position = list.Count - 1
             Dim gridView = TryCast(MainView, Views.Grid.GridView)
-            If gridView IsNot Nothing Then gridView.RaiseInitNewRow(list.Position)
+            If gridView IsNot Nothing Then gridView.RaiseInitNewRow()
         End Sub
     End Class
 End Namespace

@@ -119,18 +119,14 @@ End Namespace
 
 Namespace DevExpress.XtraEditors.Controls
     Public Enum ButtonPredefines
-        Ellipsis
         Combo
     End Enum
 
     Public Class EditorButton
         Public Sub New()
-            Me.New(ButtonPredefines.Ellipsis)
         End Sub
         Public Sub New(ByVal aKind As ButtonPredefines)
-            Kind = aKind
         End Sub
-        Public Property Kind As ButtonPredefines
     End Class
 
     Public Class EditorButtonCollection
@@ -139,10 +135,6 @@ Namespace DevExpress.XtraEditors.Controls
 
     Public Class ButtonPressedEventArgs
         Inherits EventArgs
-        Public Sub New(ByVal aButton As EditorButton)
-            Button = aButton
-        End Sub
-        Public ReadOnly Property Button As EditorButton
     End Class
 
     Public Delegate Sub ButtonPressedEventHandler(ByVal sender As Object, ByVal e As ButtonPressedEventArgs)
@@ -181,8 +173,8 @@ Namespace DevExpress.XtraEditors.Repository
         Inherits RepositoryItemTextEdit
         Public ReadOnly Property Buttons As New Controls.EditorButtonCollection
         Public Event ButtonClick As Controls.ButtonPressedEventHandler
-        Public Sub PerformClick(ByVal sender As Object, ByVal aButton As Controls.EditorButton)
-            RaiseEvent ButtonClick(sender, New Controls.ButtonPressedEventArgs(aButton))
+        Public Sub PerformClick(ByVal sender As Object)
+            RaiseEvent ButtonClick(sender, New Controls.ButtonPressedEventArgs())
         End Sub
     End Class
 
@@ -242,9 +234,6 @@ Namespace DevExpress.XtraEditors
         Public Sub EndInit() Implements ISupportInitialize.EndInit
         End Sub
     End Class
-
-    Public Interface IStyleController
-    End Interface
 
     ''' <summary>A text box whose EditValue can be bound and raises EditValueChanged.</summary>
     Public Class TextEdit

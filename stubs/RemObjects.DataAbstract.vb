@@ -106,7 +106,6 @@ End Namespace
 
 Namespace RemObjects.DataAbstract.Schema
     Public Class SchemaDataTable
-        Public Property Name As String
         Public ReadOnly Property FieldNames As New List(Of String)
         Public ReadOnly Property FieldTypes As New List(Of Type)
     End Class
@@ -122,7 +121,7 @@ Namespace RemObjects.DataAbstract.Schema
         End Sub
 
         Public Shared Function DeriveDataReaderSchema(ByVal aReader As IDataReader, ByVal aName As String) As SchemaDataTable
-            Dim table As New SchemaDataTable With {.Name = aName}
+            Dim table As New SchemaDataTable
             For i As Integer = 0 To aReader.FieldCount - 1
                 table.FieldNames.Add(aReader.GetName(i))
                 table.FieldTypes.Add(aReader.GetFieldType(i))
@@ -153,7 +152,6 @@ Namespace RemObjects.DataAbstract.Server
         Public Property Name As String
         Public Property ConnectionString As String
         Public Property [Default] As String
-        Public Property Description As String
         Public Property ConnectionType As String
     End Class
 
@@ -192,7 +190,7 @@ Namespace RemObjects.DataAbstract.Server
             ConnectionDefinitions.Clear()
             For Each definition As XElement In XDocument.Load(strFileName).Descendants("Definition")
                 ConnectionDefinitions.Add(New ConnectionDefinition With {.Name = definition.<Name>.Value, .ConnectionString = definition.<ConnectionString>.Value,
-                    .Default = definition.<Default>.Value, .Description = definition.<Description>.Value, .ConnectionType = definition.<ConnectionType>.Value})
+                    .Default = definition.<Default>.Value, .ConnectionType = definition.<ConnectionType>.Value})
             Next
             Engine.ConnectionManager = Me
         End Sub
@@ -226,9 +224,7 @@ Namespace RemObjects.DataAbstract.Server
     Public Class DataAbstractServiceSQLValidationEventArgs
         Inherits EventArgs
         Public Sub New(ByVal aService As DataAbstractService, ByVal aConnection As IAbstractConnection, ByVal aSQL As String, ByVal aParamNames As String(), ByVal aParamValues As Object(), ByVal aIsSelect As Boolean)
-            SQL = aSQL
         End Sub
-        Public ReadOnly Property SQL As String
     End Class
 
     Public Class DataAbstractServiceGetDataEventArgs

@@ -104,8 +104,6 @@ Namespace RemObjects.SDK
         Function ReadUtf8String(ByVal aName As String) As String
         Function ReadInt32(ByVal aName As String) As Integer
         Function ReadBoolean(ByVal aName As String) As Boolean
-        Function ReadDateTime(ByVal aName As String) As Date
-        Function Read(ByVal aName As String, ByVal aType As Type, ByVal aFormat As StreamingFormat) As Object
         Sub WriteAnsiString(ByVal aName As String, ByVal aValue As String)
         Sub WriteWideString(ByVal aName As String, ByVal aValue As String)
         Sub WriteUtf8String(ByVal aName As String, ByVal aValue As String)
@@ -211,35 +209,6 @@ Namespace RemObjects.SDK
         Public Function ReadBoolean(ByVal aName As String) As Boolean Implements IMessage.ReadBoolean
             Return FReader.ReadByte() <> 0
         End Function
-        Public Function ReadDateTime(ByVal aName As String) As Date Implements IMessage.ReadDateTime
-            Return New Date(FReader.ReadInt64())
-        End Function
-
-        Public Function Read(ByVal aName As String, ByVal aType As Type, ByVal aFormat As StreamingFormat) As Object Implements IMessage.Read
-            If aType Is GetType(String) Then Return ReadString()
-            If aType Is GetType(Integer) Then Return ReadInt32(aName)
-            If aType Is GetType(Boolean) Then Return ReadBoolean(aName)
-            If aType Is GetType(Date) Then Return ReadDateTime(aName)
-            If aType Is GetType(Types.Binary) Then
-                Dim length As Integer = FReader.ReadInt32()
-                If length < 0 Then Return Nothing
-                Return New Types.Binary(FReader.ReadBytes(length))
-            End If
-            If aType.IsArray Then
-                Dim count As Integer = FReader.ReadInt32()
-                If count < 0 Then Return Nothing
-                Dim items As Array = Array.CreateInstance(aType.GetElementType(), count)
-                For i As Integer = 0 To count - 1
-                    items.SetValue(Read(aName, aType.GetElementType(), aFormat), i)
-                Next
-                Return items
-            End If
-            If FReader.ReadByte() = 0 Then Return Nothing
-            Dim complex As Types.ComplexType = CType(Activator.CreateInstance(aType), Types.ComplexType)
-            complex.ReadComplex(Me)
-            Return complex
-        End Function
-
         Public Overrides Sub WriteAnsiString(ByVal aName As String, ByVal aValue As String) Implements IMessage.WriteAnsiString
             WriteString(aValue)
         End Sub
@@ -310,10 +279,6 @@ Namespace RemObjects.SDK.Types
     Public Class Binary
         Inherits MemoryStream
         Public Sub New()
-        End Sub
-        Public Sub New(ByVal aBytes As Byte())
-            Write(aBytes, 0, aBytes.Length)
-            Position = 0
         End Sub
         Public Overloads Sub Write(ByVal aBytes As Byte(), ByVal aCount As Integer)
             Write(aBytes, 0, aCount)

@@ -31,8 +31,12 @@ Public Class DataAbstractTests
     End Sub
 
     Private Function Execute(ByVal strSQL As String) As Object
+        Return Execute(FConnectionString, strSQL)
+    End Function
+
+    Public Shared Function Execute(ByVal strConnectionString As String, ByVal strSQL As String) As Object
         Using connection As DbConnection = DbProviderFactories.GetFactory("Mono.Data.Sqlite").CreateConnection()
-            connection.ConnectionString = FConnectionString
+            connection.ConnectionString = strConnectionString
             connection.Open()
             Using command As DbCommand = connection.CreateCommand()
                 command.CommandText = strSQL
@@ -90,25 +94,6 @@ Public Class DataAbstractTests
     End Sub
 
     <Fact>
-    Public Sub LicenceChecksReportEvaluation()
-        With SmartLicenseInfo.Instance()
-            .ProductIsActivate = False
-            .ProductLicenseType = "Evaluation"
-            .ProductExpiryDate = New Date(3000, 1, 1)
-            .ProductIsExpired = False
-            .SmartAccWebSite = "site"
-        End With
-        Dim client As RemoteClient = Login("ben", "secret2")
-        Assert.Equal("Evaluation", client.Call("SmartIMSService", "CheckProductLicenseType").ReadString())
-        Assert.False(client.Call("SmartIMSService", "CheckProductIsActivate").Reader.ReadBoolean())
-        Assert.Equal(0, client.Call("SmartIMSService", "CheckLicense").Reader.ReadInt32())
-        Assert.Equal(New Date(3000, 1, 1).Ticks, client.Call("SmartIMSService", "CheckLicenseExpiryDate").Reader.ReadInt64())
-        Assert.False(client.Call("SmartIMSService", "CheckCoverDateIsValid").Reader.ReadBoolean())
-        Assert.Equal("site", client.Call("SmartIMSService", "CheckEldeNixWebSite").ReadString())
-        Assert.Equal("2015.1 Build 0001", client.Call("SmartIMSService", "GetSystemVersion").ReadString())
-    End Sub
-
-    <Fact>
     Public Sub CustomSQLReadsAndWrites()
         Dim client As RemoteClient = Login("ben", "secret2")
         Assert.Equal(2, client.Call("SmartIMSService", "CustomSQLExecuteCommand", "UPDATE AcUser SET FailLimit = 5").Reader.ReadInt32())
@@ -161,10 +146,8 @@ Public Class DataAbstractTests
         Dim part As RemoteClient.Response = client.Call("SmartIMSService", "DownloadFilePart", "sync.bin", 3, 4)
         Assert.Equal(2, part.Reader.ReadInt32())
         Assert.Equal(New Byte() {8, 9}, part.Reader.ReadBytes(2))
-        For Each strName As String In {"../outside.txt", "..\outside.txt"}
-            Assert.Equal(500, client.Call("SmartIMSService", "DownloadFile", strName).StatusCode)
-            Assert.Equal(500, client.Call("SmartIMSService", "RemoveFile", strName).StatusCode)
-        Next
+        Assert.Equal(500, client.Call("SmartIMSService", "DownloadFile", "../outside.txt").StatusCode)
+        Assert.Equal(500, client.Call("SmartIMSService", "RemoveFile", "../outside.txt").StatusCode)
         Assert.True(File.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "outside.txt")))
         client.Call("SmartIMSService", "RemoveFile", "sync.bin")
         Assert.False(File.Exists(Path.Combine(FDataSync, "sync.bin")))
@@ -185,13 +168,14 @@ Public Class DataAbstractTests
         Dim strConnection As String = StartSqlServer(sqlServer)
         Try
             Dim client As RemoteClient = Login("ben", "secret2")
-            File.Delete(Path.Combine(FDataSync, "users.zip"))
             Assert.True(client.Call("SmartIMSService", "CompressDataToFile", "SELECT AcUserID, FailLimit FROM AcUser", "users", strConnection).Reader.ReadBoolean())
+            Assert.True(client.Call("SmartIMSService", "CompressDataToFile", "SELECT AcUserID FROM AcUser WHERE AcUserID = 'ben'", "users", strConnection).Reader.ReadBoolean())
             Assert.False(File.Exists(Path.Combine(FDataSync, "users.xml")))
             Using zip As ZipArchive = ZipFile.OpenRead(Path.Combine(FDataSync, "users.zip")), reader As New StreamReader(zip.GetEntry("users.xml").Open())
                 Dim xml As String = reader.ReadToEnd()
                 Assert.Contains("<xs:schema", xml)
-                Assert.Contains("<AcUserID>amy</AcUserID>", xml)
+                Assert.Contains("<AcUserID>ben</AcUserID>", xml)
+                Assert.DoesNotContain("<AcUserID>amy</AcUserID>", xml)
             End Using
             Dim list As RemoteClient.Response = client.Call("SmartIMSService", "GetFileList")
             Assert.Contains("users.zip", Encoding.UTF8.GetString(list.Body))

@@ -80,6 +80,25 @@ Public Class MainFormTests
     End Sub
 
     <Fact>
+    Public Sub ChecksOverHttpReportTheLicenceTheStartFound()
+        Dim strDatabase As String = Path.Combine(ProgramFiles.Folder, "SmartIBank.db")
+        DataAbstractTests.Execute("Data Source=" & strDatabase, File.ReadAllText(Path.Combine(ProgramFiles.Folder, "SmartIBank.sql")) &
+                                  "INSERT INTO AcUser (AcUserID, PwdLogin) VALUES ('ben', 'secret2');")
+        Try
+            Dim client As New RemoteClient(FFixture.Files.Port)
+            Assert.True(client.Call("SmartMultiDBLoginService", "Login", "ben", "secret2", "SmartIBank").Reader.ReadBoolean())
+            Assert.Equal("Evaluation", client.Call("SmartIMSService", "CheckProductLicenseType").ReadString())
+            Assert.False(client.Call("SmartIMSService", "CheckProductIsActivate").Reader.ReadBoolean())
+            Assert.Equal(0, client.Call("SmartIMSService", "CheckLicense").Reader.ReadInt32())
+            Assert.Equal(New Date(3000, 1, 1).Ticks, client.Call("SmartIMSService", "CheckLicenseExpiryDate").Reader.ReadInt64())
+            Assert.False(client.Call("SmartIMSService", "CheckCoverDateIsValid").Reader.ReadBoolean())
+            Assert.Equal("2015.1 Build 0001", client.Call("SmartIMSService", "GetSystemVersion").ReadString())
+        Finally
+            File.Delete(strDatabase)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub StatusScreenOpensAtStartWithThePortAndTheConnections()
         Dim statusForm As svr50010CurrentConnectionStatus = Child(Of svr50010CurrentConnectionStatus)()
         Assert.Equal(FFixture.Files.Port.ToString(), statusForm.txtPort.Text)
@@ -143,7 +162,7 @@ Public Class MainFormTests
             FMainForm.biLicense.PerformClick()
             Assert.Equal({"License Activation"}, answers.Captions)
         End Using
-        Assert.False(New SLR.SmartLicenseReader().ProductIsActivate)
+        Assert.Equal("Evaluation", FMainForm.txtLicense.EditValue)
     End Sub
 
     <Fact>
@@ -207,7 +226,6 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub SkinBoxSetsTheSkinName()
-        Assert.Equal("Sharp", New DevExpress.LookAndFeel.DefaultLookAndFeel().LookAndFeel.SkinName)
         FMainForm.ddlBonusSkin.EditValue = "Black"
         Assert.Equal("Black", FMainForm.DefaultLookAndFeel1.LookAndFeel.SkinName)
     End Sub

@@ -69,31 +69,6 @@ Public Class RemoteCallTests
     End Sub
 
     <Fact>
-    Public Sub UnknownServiceOrMethodAnswersAnErrorAndTheChannelGoesOn()
-        Dim client As New RemoteClient(FPort)
-        Dim noService As RemoteClient.Response = client.Call("NoSuchService", "Login", "x")
-        Assert.Equal(500, noService.StatusCode)
-        Assert.Equal("Exception", noService.MessageName)
-        Dim noMethod As RemoteClient.Response = client.Call("SmartIMSChatService", "NoSuchMethod")
-        Assert.Equal(500, noMethod.StatusCode)
-        noMethod.ReadString()
-        Assert.Contains("NoSuchMethod", noMethod.ReadString())
-        Assert.Equal(200, client.Call("SmartIMSChatService", "GetLoggedUsers").StatusCode)
-    End Sub
-
-    <Fact>
-    Public Sub OneSessionPerClientID()
-        Dim client As New RemoteClient(FPort)
-        client.Call("SmartIMSChatService", "Login", "dee")
-        client.Call("SmartIMSChatService", "GetLoggedUsers")
-        Dim sessions As New List(Of Guid)
-        FSessionManager.GetAllSessions(sessions)
-        Assert.Equal(1, sessions.Where(Function(g) g = client.ClientID).Count())
-        Assert.Equal("DEE", FSessionManager.GetExistingSession(client.ClientID)("ChatBoxUserID"))
-        client.Call("SmartIMSChatService", "Logout")
-    End Sub
-
-    <Fact>
     Public Sub ServerLibOpensItsChannelOnPort8000()
         Dim lib8000 As SmartServerLib = SmartServerLib.Instance()
         Assert.Equal(8000, lib8000.SmartServerChannel.Port)

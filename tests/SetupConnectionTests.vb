@@ -84,14 +84,17 @@ Public Class SetupConnectionTests
     End Sub
 
     <Fact>
-    Public Sub ConnectionStringButtonEditsThroughTheDialog()
+    Public Sub ConnectionStringButtonWritesTheNewRowsString()
+        Navigator().AddNewItem.PerformClick()
         Dim grid As DevExpress.XtraGrid.GridControl = FForm.grdMaster
         Dim column As Integer = grid.Columns("ConnectionString").Index
-        Using answers As New Dialogs("Other.db")
-            GetType(DataGridView).GetMethod("OnCellContentClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(grid, {New DataGridViewCellEventArgs(column, 0)})
+        Using answers As New Dialogs("Data Source=127.0.0.1,1433;User ID=sa")
+            GetType(DataGridView).GetMethod("OnCellContentClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(grid, {New DataGridViewCellEventArgs(column, 1)})
             Assert.Equal({"Connection String"}, answers.Captions)
         End Using
-        Assert.Equal("data source=Other.db", Detail.Rows(0)("ConnectionString"))
+        FForm.gvMaster.SetFocusedRowCellValue("Name", "Second")
+        FForm.bsDetail.EndEdit()
+        Assert.Equal("Data Source=127.0.0.1,1433;User ID=sa", Detail.Rows(1)("ConnectionString"))
     End Sub
 
     <Fact>
