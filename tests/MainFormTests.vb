@@ -93,6 +93,9 @@ Public Class MainFormTests
             Assert.Equal(New Date(3000, 1, 1).Ticks, client.Call("SmartIMSService", "CheckLicenseExpiryDate").Reader.ReadInt64())
             Assert.False(client.Call("SmartIMSService", "CheckCoverDateIsValid").Reader.ReadBoolean())
             Assert.Equal("2015.1 Build 0001", client.Call("SmartIMSService", "GetSystemVersion").ReadString())
+            ' The reader stand-in gives no web site; one set later is what CheckEldeNixWebSite reads.
+            SmartLicenseInfo.Instance().SmartAccWebSite = "site"
+            Assert.Equal("site", client.Call("SmartIMSService", "CheckEldeNixWebSite").ReadString())
         Finally
             File.Delete(strDatabase)
         End Try
