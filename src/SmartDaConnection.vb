@@ -69,13 +69,13 @@ Public Class SmartDaConnection
                 If bFirstDetail Then bFirstDetail = False
                 ' Only these direct children are copied, so the nested Definitions element is
                 ' skipped here. The Integer columns convert InnerText, so a non-numeric
-                ' MaxPoolSize throws.
+                ' MaxPoolSize throws; an empty one stays DBNull.
                 If N1.Name.Equals("PoolingEnabled") Or _
                 N1.Name.Equals("PoolingBehavior") Or _
                 N1.Name.Equals("MaxPoolSize") Or _
                 N1.Name.Equals("WaitIntervalSeconds") Or _
                 N1.Name.Equals("PoolTimeoutSeconds") Then
-                    drMaster.Item(N1.Name) = N1.InnerText
+                    If N1.InnerText <> "" Then drMaster.Item(N1.Name) = N1.InnerText
                 End If
             Next
         Next
@@ -101,9 +101,9 @@ Public Class SmartDaConnection
             Dim N1 As Xml.XmlNode
             For Each N1 In xmlNDetail
                 If bFirstDetail Then bFirstDetail = False
-                ' Every child node name must be a DtConnection column; an unknown element, or
-                ' a comment node named "#comment", throws.
-                drDetail.Item(N1.Name) = N1.InnerText
+                ' Every child element name must be a DtConnection column; an unknown element
+                ' throws. Comments are skipped.
+                If N1.NodeType = XmlNodeType.Element Then drDetail.Item(N1.Name) = N1.InnerText
             Next
             DtConnection.Rows.Add(drDetail)
         Next
@@ -150,7 +150,7 @@ Public Class SmartDaConnection
 
             xDoc.Flush()
         Finally
-            xDoc.Close()
+            If xDoc IsNot Nothing Then xDoc.Close()
             xDoc = Nothing
         End Try
     End Sub

@@ -76,19 +76,26 @@ Public Class SmartUpdaterInfo
   Function getProgramCommand() As String
     ' Produces e.g.
     ' "ProgramName=iBankServerSocket;ProgramVersion=2015.1;ProgramBuild=0001;ProgramPath=...;CoverYearVersion=..."
-    ' as one argument string.
-    Return String.Format("{0}={1};{2}={3};{4}={5};{6}={7};{8}={9}", SmartUpdaterInfo.ParamProgramName, ProgramName, SmartUpdaterInfo.ParamProgramVersion, ProgramVersion, SmartUpdaterInfo.ParamProgramBuildNo, ProgramBuildNo, SmartUpdaterInfo.ParamProgramPath, ProgramPath, SmartUpdaterInfo.ParamCoverYearVersion, SmartCover.Instance().CoverYearVersion)
+    ' in quotes, so a program path with spaces stays one argument.
+    Return String.Format("""{0}={1};{2}={3};{4}={5};{6}={7};{8}={9}""", SmartUpdaterInfo.ParamProgramName, ProgramName, SmartUpdaterInfo.ParamProgramVersion, ProgramVersion, SmartUpdaterInfo.ParamProgramBuildNo, ProgramBuildNo, SmartUpdaterInfo.ParamProgramPath, ProgramPath, SmartUpdaterInfo.ParamCoverYearVersion, SmartCover.Instance().CoverYearVersion)
   End Function
 
   Shared Sub KillSmartUpdater()
     ' The name is given without ".exe" and matches every running SmartUpdater, wherever it was
     ' started from.
     Dim smartUpdaterProcess() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcessesByName("SmartUpdater")
-    Dim Process As New System.Diagnostics.Process
-    For Each Process In smartUpdaterProcess
-      Process.Kill()
-      ' Waiting lets each old instance end fully before a new one is launched.
-      Process.WaitForExit()
+    For Each Process As System.Diagnostics.Process In smartUpdaterProcess
+      Try
+        Process.Kill()
+        ' Waiting lets each old instance end fully before a new one is launched.
+        Process.WaitForExit()
+      Catch ex As InvalidOperationException
+        ' It ended on its own before Kill.
+      Catch ex As System.ComponentModel.Win32Exception
+        ' It cannot be ended from here; the new instance is started all the same.
+      Finally
+        Process.Dispose()
+      End Try
     Next
   End Sub
 

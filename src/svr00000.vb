@@ -424,8 +424,8 @@ Partial Public Class svr00000
     End Sub
     Private Sub OpenSessionManagement()
 
-        ' One session management form is created and then reused each time it is opened.
-        If FSessionManagementForm Is Nothing Then
+        ' One session management form is created and then reused until it is closed.
+        If FSessionManagementForm Is Nothing OrElse FSessionManagementForm.IsDisposed Then
 
             FSessionManagementForm = New svr50020SessionManagement
 

@@ -142,9 +142,8 @@ Public Class svr20010SetupConnection
             End If
         End If
 
-        ' The port is not part of dsMaster, so changing only the port does not count as a change
-        ' here.
-        If dsMaster.HasChanges() Then
+        ' The port is not part of dsMaster, so it is compared with the saved port.
+        If dsMaster.HasChanges() OrElse txtPort.Text <> SmartServerEmbeddedDB.Instance.ServerPort Then
             If MessageBox.Show("Do you want to save your setting before close this form?", "Save Change", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
                 Try
                     SmartDaConnection.CreateXML(dsMaster)
@@ -155,6 +154,8 @@ Public Class svr20010SetupConnection
                                           MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, "Save Connection Settings", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    ' The form stays open, so the settings are not lost.
+                    e.Cancel = True
                 End Try
             End If
         End If

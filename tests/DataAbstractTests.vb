@@ -65,6 +65,10 @@ Public Class DataAbstractTests
         client.Call("SmartMultiDBLoginService", "Logout")
         Assert.Null(FServer.SessionManager.GetExistingSession(client.ClientID))
         Assert.Equal(500, client.Call("SmartIMSService", "GetSystemVersion").StatusCode)
+        Dim undefined As RemoteClient.Response = client.Call("SmartMultiDBLoginService", "Login", "amy", "secret", "None")
+        Assert.Equal(500, undefined.StatusCode)
+        Assert.Equal({"DAException", "Connection None is not defined"}, {undefined.ReadString(), undefined.ReadString()})
+        Assert.Null(FServer.SessionManager.GetExistingSession(client.ClientID))
     End Sub
 
     <Fact>
@@ -89,6 +93,8 @@ Public Class DataAbstractTests
         Assert.Equal(2, names.Reader.ReadInt32())
         Assert.Equal({"Test", "Other"}, {names.ReadString(), names.ReadString()})
         Assert.Equal("Test", client.Call("SmartMultiDBLoginService", "GetDefaultConnectionName").ReadString())
+        Assert.Equal(500, client.Call("SmartMultiDBLoginService", "GetConnectionString", "Test").StatusCode)
+        client = Login("amy", "secret")
         Assert.Equal(FConnectionString, client.Call("SmartMultiDBLoginService", "GetConnectionString", "Test").ReadString())
         Assert.Equal("", client.Call("SmartMultiDBLoginService", "GetConnectionString", "None").ReadString())
     End Sub
@@ -116,6 +122,13 @@ Public Class DataAbstractTests
         Dim amy As RemoteClient = Login("amy", "secret"), ben As RemoteClient = Login("ben", "secret2")
         Dim users As RemoteClient.Response = amy.Call("SmartIMSService", "GetSessionUserList")
         Assert.Equal(2, users.Reader.ReadInt32())
+        ' Chat sessions hold no UserID; private messages and approvals pass over them.
+        Dim eve As RemoteClient = FServer.NewClient(), fay As RemoteClient = FServer.NewClient()
+        eve.Call("SmartIMSChatService", "Login", "eve")
+        fay.Call("SmartIMSChatService", "Login", "fay")
+        Assert.Equal(200, eve.Call("SmartIMSChatService", "SendMessage", "psst", "fay").StatusCode)
+        Dim message As RemoteClient.Response = fay.GetEvents().Single()
+        Assert.Equal({"EVE", "psst"}, {message.ReadString(), message.ReadString()})
         amy.Call("SmartIMSService", "SendRequestForApproval", "T1")
         Assert.Empty(amy.GetEvents())
         Dim request As RemoteClient.Response = ben.GetEvents().Single()
@@ -124,6 +137,8 @@ Public Class DataAbstractTests
         Assert.Empty(ben.GetEvents())
         Dim respond As RemoteClient.Response = amy.GetEvents().Single()
         Assert.Equal({"OnRespondApproval", "T1", "amy"}, {respond.MessageName, respond.ReadString(), respond.ReadString()})
+        eve.Call("SmartIMSChatService", "Logout")
+        fay.Call("SmartIMSChatService", "Logout")
     End Sub
 
     <Fact>
@@ -153,13 +168,15 @@ Public Class DataAbstractTests
         Assert.False(File.Exists(Path.Combine(FDataSync, "sync.bin")))
     End Sub
 
-    ''' <summary>Starts the SQL Server stand-in over this test's database; gives its connection string.</summary>
+    ''' <summary>Starts the SQL Server stand-in over this test's database and defines a connection to
+    ''' it; gives its connection string.</summary>
     Private Function StartSqlServer(ByRef aServer As Process) As String
         Dim port As Integer = TestServer.FreePort()
         Dim database As String = FConnectionString.Substring("Data Source=".Length)
         aServer = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" {1} ""{2}""", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SqlServer.exe"), port, database)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         aServer.StandardOutput.ReadLine()
-        Return String.Format("Data Source=127.0.0.1,{0};User ID=sa;Password=sa;Encrypt=false", port)
+        StartSqlServer = String.Format("Data Source=127.0.0.1,{0};User ID=sa;Password=sa;Encrypt=false", port)
+        Engine.ConnectionManager.ConnectionDefinitions.Add(New ConnectionDefinition With {.Name = "Sql", .ConnectionString = StartSqlServer, .ConnectionType = "MSSQL"})
     End Function
 
     <Fact>
@@ -181,6 +198,7 @@ Public Class DataAbstractTests
             Assert.Contains("users.zip", Encoding.UTF8.GetString(list.Body))
             Dim download As RemoteClient.Response = client.Call("SmartIMSService", "DownloadFile", "users.zip")
             Assert.Equal(File.ReadAllBytes(Path.Combine(FDataSync, "users.zip")), download.Reader.ReadBytes(download.Reader.ReadInt32()))
+            Assert.Equal(500, client.Call("SmartIMSService", "CompressDataToFile", "SELECT AcUserID FROM AcUser", "other", strConnection & ";Database=master").StatusCode)
         Finally
             sqlServer.Kill()
         End Try
@@ -199,8 +217,9 @@ Public Class DataAbstractTests
                 Dim form As SerializeFileForm = GenericXmlSerializer.DeserializeObject(Of SerializeFileForm)(unzip.ReadToEnd())
                 Assert.Equal({"amy", "ben"}, form.RemoteDataset.Tables("UserData").Rows.Cast(Of DataRow)().Select(Function(r) r("AcUserID")))
             End Using
-            Dim unreachable As String = String.Format("Data Source=127.0.0.1,{0};User ID=sa;Password=sa;Connect Timeout=2", TestServer.FreePort())
-            Assert.False(client.Call("SmartIMSService", "CompressDataToRecord", "SELECT AcUserID FROM AcUser", "users", "POS", unreachable).Reader.ReadBoolean())
+            Assert.False(client.Call("SmartIMSService", "CompressDataToRecord", "SELECT * FROM NoTable", "users", "POS", strConnection).Reader.ReadBoolean())
+            Assert.Equal(500, client.Call("SmartIMSService", "CompressDataToRecord", "SELECT AcUserID FROM AcUser", "other", "POS", strConnection & ";Database=master").StatusCode)
+            Assert.Equal(1L, Execute("SELECT COUNT(*) FROM AcFileCompressed"))
         Finally
             sqlServer.Kill()
         End Try

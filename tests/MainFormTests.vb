@@ -215,16 +215,22 @@ Public Class MainFormTests
             FMainForm.biCheckUpdates.PerformClick()
         End Using
         Assert.Equal(updater, SmartServerEmbeddedDB.Instance().retrieveSmartUpdaterPath())
-        Assert.Equal(SmartUpdaterInfo.Instance().getProgramCommand(), UpdaterCommandLine())
+        Assert.Equal(SmartUpdaterInfo.Instance().getProgramCommand().Trim(""""c), UpdaterCommandLine())
     End Sub
 
     <Fact>
     Public Sub CheckUpdatesStartsTheSavedUpdaterWithTheProgramCommand()
         File.Delete(UpdaterRecord)
         SmartServerEmbeddedDB.Instance().UpdateSmartUpdaterPath(Path.Combine(ProgramFiles.Folder, "SmartUpdater.exe"))
-        FMainForm.biCheckUpdates.PerformClick()
-        Assert.StartsWith("ProgramName=iBankServerSocket;ProgramVersion=2015.1;ProgramBuild=0001;ProgramPath=", UpdaterCommandLine())
-        Assert.Equal(SmartUpdaterInfo.Instance().getProgramCommand(), UpdaterCommandLine())
+        Dim strProgramPath As String = SmartUpdaterInfo.Instance().ProgramPath
+        SmartUpdaterInfo.Instance().ProgramPath = "/opt/Smart iBank/SmartIBank.exe"
+        Try
+            FMainForm.biCheckUpdates.PerformClick()
+        Finally
+            SmartUpdaterInfo.Instance().ProgramPath = strProgramPath
+        End Try
+        Assert.Equal("ProgramName=iBankServerSocket;ProgramVersion=2015.1;ProgramBuild=0001;ProgramPath=/opt/Smart iBank/SmartIBank.exe;CoverYearVersion=" &
+                     SmartCover.Instance().CoverYearVersion, UpdaterCommandLine())
     End Sub
 
     <Fact>
@@ -239,6 +245,9 @@ Public Class MainFormTests
         Dim sessions As svr50020SessionManagement = Child(Of svr50020SessionManagement)()
         Assert.NotNull(sessions.myEventSinkManager)
         Assert.Equal("svr50020SessionManagement", sessions.SmartObjectID)
+        sessions.Close()
+        FMainForm.biApplicationLog.PerformClick()
+        Assert.NotSame(sessions, Child(Of svr50020SessionManagement)())
     End Sub
 
     <Fact>

@@ -122,6 +122,17 @@ Public Class SetupConnectionTests
     <Fact>
     Public Sub ClosingWithChangesAsksToSave()
         FForm.grdMaster.Rows(0).Cells("Description").Value = "Unsaved"
+        File.Delete(ProgramFiles.ConnectionsFile)
+        Directory.CreateDirectory(ProgramFiles.ConnectionsFile)
+        Try
+            Using answers As New Dialogs(DialogResult.Yes, DialogResult.OK)
+                FForm.Close()
+                Assert.Equal({"Save Change", "Save Connection Settings"}, answers.Captions)
+            End Using
+            Assert.False(FForm.IsDisposed)
+        Finally
+            Directory.Delete(ProgramFiles.ConnectionsFile)
+        End Try
         Using answers As New Dialogs(DialogResult.Yes, DialogResult.OK)
             FForm.Close()
             Assert.Equal({"Save Change", "Reminder"}, answers.Captions)

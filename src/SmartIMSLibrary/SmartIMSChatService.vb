@@ -54,15 +54,15 @@ Namespace SmartIMSLibrary
             Dim lResult As String
             Dim lUserInfo As TUserInfo
 
-            If m_UsersList.ContainsKey(lKey) Then
-                Throw New Exception(String.Format("User {0} already logged in!", aUserID))
-            End If
-            lUserInfo = New TUserInfo()
-            lUserInfo.UserID = aUserID
-            lUserInfo.SessionID = SessionID.ToString()
-            lResult = "{" & lUserInfo.SessionID & "}"
-
             SyncLock m_UsersList
+                If m_UsersList.ContainsKey(lKey) Then
+                    Throw New Exception(String.Format("User {0} already logged in!", aUserID))
+                End If
+                lUserInfo = New TUserInfo()
+                lUserInfo.UserID = aUserID
+                lUserInfo.SessionID = SessionID.ToString()
+                lResult = "{" & lUserInfo.SessionID & "}"
+
                 m_UsersList.Add(lKey, lUserInfo)
                 Me.UserID = lKey
             End SyncLock
@@ -101,7 +101,8 @@ Namespace SmartIMSLibrary
                 lSessions = New List(Of RemObjects.SDK.Server.ISession)
                 SessionManager.GetAllSessions(lSessions)
                 For Each lSession As RemObjects.SDK.Server.ISession In lSessions
-                    If lSession("ChatBoxUserID").ToString().Equals(aDestination, StringComparison.OrdinalIgnoreCase) Then
+                    ' A session of another service holds no chat user.
+                    If String.Equals(CStr(lSession("ChatBoxUserID")), aDestination, StringComparison.OrdinalIgnoreCase) Then
                         lChatEvents = CType(Me.GetEventSink(GetType(IHTTPChatEvents), New Guid() {lSession.SessionID}), IHTTPChatEvents)
                         lChatEvents.OnSendMessage(Me.UserID, aMessageText, True)  'private
                         Exit For
@@ -111,9 +112,11 @@ Namespace SmartIMSLibrary
         End Sub
 
         Public Overridable Function GetLoggedUsers() As TUserInfo() Implements ISmartIMSChatService.GetLoggedUsers
-            Dim lUsers(m_UsersList.Values.Count - 1) As TUserInfo
-            m_UsersList.Values.CopyTo(lUsers, 0)
-            Return lUsers
+            SyncLock m_UsersList
+                Dim lUsers(m_UsersList.Values.Count - 1) As TUserInfo
+                m_UsersList.Values.CopyTo(lUsers, 0)
+                Return lUsers
+            End SyncLock
         End Function
 
     End Class

@@ -276,6 +276,7 @@ Public Class SmartIMSService
 #End Region
 
   Function CompressDataToFile(ByVal SQL As String, ByVal FileName As String, ByVal ConnectionString As String) As Boolean Implements ISmartIMSService.CompressDataToFile
+    ValidateCompressSQL(SQL, ConnectionString)
     Dim myConnection As New SqlConnection()
     myConnection.ConnectionString = ConnectionString
     Dim myCommand As New SqlDataAdapter(SQL, myConnection)
@@ -305,6 +306,7 @@ Public Class SmartIMSService
   End Function
 
   Function CompressDataToRecord(ByVal SQL As String, ByVal FileName As String, ByVal FileSource As String, ByVal ConnectionString As String) As Boolean Implements ISmartIMSService.CompressDataToRecord
+    ValidateCompressSQL(SQL, ConnectionString)
     Dim myConnection As New SqlConnection()
     myConnection.ConnectionString = ConnectionString
     Dim myCommand As New SqlDataAdapter(SQL, myConnection)
@@ -333,25 +335,45 @@ Public Class SmartIMSService
     End Try
   End Function
 
+  ''' <summary>
+  ''' The compress calls run the client's SQL only as the custom SQL calls do, and only on a
+  ''' connection string of one of the server's own connection definitions.
+  ''' </summary>
+  Private Sub ValidateCompressSQL(ByVal SQL As String, ByVal ConnectionString As String)
+    If Not AllowDataAccess Then
+      Throw New DAException("Data access has been disabled (CompressData)")
+    End If
+    If Not AllowExecuteSQL Then
+      Throw New DAException("Execution of SQL has been disabled (CompressData)")
+    End If
+    If Not Engine.ConnectionManager.ConnectionDefinitions.Exists(Function(d) d.ConnectionString = ConnectionString) Then
+      Throw New DAException("The connection string is not one of the server's connections")
+    End If
+    TriggerValidateDirectSQLAccess(New DataAbstractServiceSQLValidationEventArgs(Me, Connection, SQL, New String() {}, New Object() {}, True))
+  End Sub
+
 #Region "Document Approval"
   Public Overridable Sub SendRequestForApproval(ByVal strTransactionID As String) Implements ISmartIMSService.SendRequestForApproval
     Dim readerFindApprover As IDataReader
     readerFindApprover = ServiceSchema.NewDataReader(Connection, "FindApproverRecordByTransactionID", New String() {"AcCusApprovalID"}, New Object() {strTransactionID})
     With readerFindApprover
-      Do While .Read()
-        Dim aUserID As String
-        aUserID = .GetValue(0).ToString
-        Dim arrSessList As New List(Of System.Guid)
-        SessionManager.GetAllSessions(arrSessList)
-        For i As Integer = 0 To arrSessList.Count - 1
-          Dim logUserID As String = CType(SessionManager.GetExistingSession(arrSessList(i))("UserID"), String)
-          If logUserID.Equals(aUserID, StringComparison.OrdinalIgnoreCase) Then
-            Dim sink As ISmartIMSApprovalEvents = CType(GetEventSink(GetType(ISmartIMSApprovalEvents), arrSessList(i)), ISmartIMSApprovalEvents)
-            sink.OnRequestApproval(strTransactionID, aUserID)
-          End If
-        Next i
-      Loop
-      .Close()
+      Try
+        Do While .Read()
+          Dim aUserID As String
+          aUserID = .GetValue(0).ToString
+          Dim arrSessList As New List(Of System.Guid)
+          SessionManager.GetAllSessions(arrSessList)
+          For i As Integer = 0 To arrSessList.Count - 1
+            Dim logUserID As String = CType(SessionManager.GetExistingSession(arrSessList(i))("UserID"), String)
+            If String.Equals(logUserID, aUserID, StringComparison.OrdinalIgnoreCase) Then
+              Dim sink As ISmartIMSApprovalEvents = CType(GetEventSink(GetType(ISmartIMSApprovalEvents), arrSessList(i)), ISmartIMSApprovalEvents)
+              sink.OnRequestApproval(strTransactionID, aUserID)
+            End If
+          Next i
+        Loop
+      Finally
+        .Close()
+      End Try
     End With
   End Sub
 
@@ -359,20 +381,23 @@ Public Class SmartIMSService
     Dim readerFindApprover As IDataReader
     readerFindApprover = ServiceSchema.NewDataReader(Connection, "FindRequestorRecordByTransactionID", New String() {"AcCusApprovalID"}, New Object() {strTransactionID})
     With readerFindApprover
-      Do While .Read()
-        Dim aUserID As String
-        aUserID = .GetValue(0).ToString
-        Dim arrSessList As New List(Of System.Guid)
-        SessionManager.GetAllSessions(arrSessList)
-        For i As Integer = 0 To arrSessList.Count - 1
-          Dim logUserID As String = CType(SessionManager.GetExistingSession(arrSessList(i))("UserID"), String)
-          If logUserID.Equals(aUserID, StringComparison.OrdinalIgnoreCase) Then
-            Dim sink As ISmartIMSApprovalRespondEvents = CType(GetEventSink(GetType(ISmartIMSApprovalRespondEvents), arrSessList(i)), ISmartIMSApprovalRespondEvents)
-            sink.OnRespondApproval(strTransactionID, aUserID)
-          End If
-        Next i
-      Loop
-      .Close()
+      Try
+        Do While .Read()
+          Dim aUserID As String
+          aUserID = .GetValue(0).ToString
+          Dim arrSessList As New List(Of System.Guid)
+          SessionManager.GetAllSessions(arrSessList)
+          For i As Integer = 0 To arrSessList.Count - 1
+            Dim logUserID As String = CType(SessionManager.GetExistingSession(arrSessList(i))("UserID"), String)
+            If String.Equals(logUserID, aUserID, StringComparison.OrdinalIgnoreCase) Then
+              Dim sink As ISmartIMSApprovalRespondEvents = CType(GetEventSink(GetType(ISmartIMSApprovalRespondEvents), arrSessList(i)), ISmartIMSApprovalRespondEvents)
+              sink.OnRespondApproval(strTransactionID, aUserID)
+            End If
+          Next i
+        Loop
+      Finally
+        .Close()
+      End Try
     End With
   End Sub
 #End Region
@@ -400,6 +425,8 @@ Public Class SmartIMSService
   End Function
 
   Public Overridable Function GetFileList() As TFileInfo() Implements ISmartIMSService.GetFileList
+    ' The folder is made by the first compress to file; until then there are no files.
+    If Not IO.Directory.Exists(FDataSyncFolder) Then Return New TFileInfo() {}
     Dim x As IO.FileInfo() = New IO.DirectoryInfo(FDataSyncFolder).GetFiles("*.*")
     Dim c As Integer = x.GetLength(0)
     Dim m_FileInfo(c - 1) As TFileInfo

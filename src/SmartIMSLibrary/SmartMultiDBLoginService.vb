@@ -35,14 +35,14 @@ Namespace SmartIMSLibrary
 		'Do not modify it using the code editor.
 		Private Sub InitializeComponent()
 			AcquireConnection = False
-			AllowDataAccess = True
-			AllowDynamicSelect = True
-			AllowDynamicWhere = True
-			AllowExecuteCommands = True
-			AllowExecuteSQL = True
+			AllowDataAccess = False
+			AllowDynamicSelect = False
+			AllowDynamicWhere = False
+			AllowExecuteCommands = False
+			AllowExecuteSQL = False
 			AllowHttpSchemaAccess = True
 			AllowSchemaAccess = True
-			AllowUpdates = True
+			AllowUpdates = False
 			ServiceSchemaName = "SmartIMSService"
 		End Sub
 		'Dispose cleans up the component and is a required override
@@ -75,13 +75,16 @@ Namespace SmartIMSLibrary
 						Dim BarredType As String
 						Dim BarredLimit As Integer
 						Dim BarredDate As Date
-						Do While AcUserBar.Read
-							CountFail = AcUserBar.GetValue(0).ToString
-							BarredType = AcUserBar.GetValue(1).ToString
-							BarredLimit = AcUserBar.GetValue(2).ToString
-							BarredDate = AcUserBar.GetValue(3)
-						Loop
-						AcUserBar.Close()
+						Try
+							Do While AcUserBar.Read
+								CountFail = AcUserBar.GetValue(0).ToString
+								BarredType = AcUserBar.GetValue(1).ToString
+								BarredLimit = AcUserBar.GetValue(2).ToString
+								BarredDate = AcUserBar.GetValue(3)
+							Loop
+						Finally
+							AcUserBar.Close()
+						End Try
 
 						If Not BarredType = "" And Not BarredType = "BARRED" Then
 							If CountFail >= BarredLimit Then
@@ -120,6 +123,10 @@ Namespace SmartIMSLibrary
 					Call SubscribeClientEventSink(GetType(ISmartIMSApprovalRespondEvents))
 				End If
 			Catch ex As Exception
+				' The client gets the error, and no half-made session is left.
+				e.LoginSuccessful = False
+				DestroySession()
+				Throw
 			End Try
 		End Sub
 
@@ -145,6 +152,11 @@ Namespace SmartIMSLibrary
 
 		Public Function GetConnectionString(ByVal ConnectionName As String) As String Implements ISmartMultiDBLoginService.GetConnectionString
 			Dim result As String = String.Empty
+
+			' Only a logged-in client gets a connection string.
+			If SessionManager.GetExistingSession(SessionID)?("UserID") Is Nothing Then
+				Throw New SessionNotFoundException(SessionID)
+			End If
 
 			Dim ConnectionDef As ConnectionDefinition = Engine.ConnectionManager.ConnectionDefinitions.FindItem(ConnectionName)
 
