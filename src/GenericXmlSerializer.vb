@@ -11,8 +11,7 @@ Public Class GenericXmlSerializer
 
     Public Shared Function StringToUTF8ByteArray(ByVal pXmlString As String) As Byte()
         Dim encoding As New System.Text.UTF8Encoding()
-        Dim byteArray As Byte() = encoding.GetBytes(pXmlString)
-        Return byteArray
+        Return encoding.GetBytes(pXmlString)
     End Function
 
     ' Serialize an object into an XML string
@@ -40,7 +39,6 @@ Public Class GenericXmlSerializer
         ' as UTF-8 bytes before parsing, and Nothing throws before deserialization starts.
         Dim xs As XmlSerializer = New XmlSerializer(GetType(T))
         Dim memoryStream As MemoryStream = New MemoryStream(StringToUTF8ByteArray(xml))
-        Dim xmlTextWriter As XmlTextWriter = New XmlTextWriter(memoryStream, System.Text.Encoding.UTF8)
         Dim obj As T = CType(xs.Deserialize(memoryStream), T)
         memoryStream.Dispose()
         Return obj

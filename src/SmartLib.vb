@@ -15,8 +15,8 @@ Public Class SmartLib
     ''' MdiParent must be set before Show, or the form opens as a separate top-level window.
     ''' </summary>
     Public Shared Sub CallMDI(ByVal fParentForm As XtraForm, ByVal fChildForm As XtraForm)
-        CType(fChildForm, Form).MdiParent = fParentForm
-        CType(fChildForm, Control).Show()
+        fChildForm.MdiParent = fParentForm
+        fChildForm.Show()
     End Sub
 
     ''' <summary>
@@ -26,20 +26,19 @@ Public Class SmartLib
     ''' </summary>
     Public Shared Sub CallMDI(ByVal fParentForm As XtraForm, ByVal strFormName As String)
         Try
-            For Each Item As XtraForm In CType(fParentForm, Form).MdiChildren
-                If CType(Item, Control).Name.Equals(strFormName) Then
-                    CType(Item, Control).Focus()
+            For Each Item As XtraForm In fParentForm.MdiChildren
+                If Item.Name.Equals(strFormName) Then
+                    Item.Focus()
                     Exit Sub
                 End If
             Next
 
-            Dim asm As System.Reflection.Assembly = Reflection.Assembly.GetExecutingAssembly()
             ' CreateInstance returns Nothing when no type matches, so the MdiParent assignment
             ' below raises NullReferenceException, which is reported as an unknown form name.
-            Dim aForm As XtraForm = CType(asm.CreateInstance("SmartIBank." & strFormName, True), XtraForm)
+            Dim aForm As XtraForm = CType(Reflection.Assembly.GetExecutingAssembly().CreateInstance("SmartIBank." & strFormName, True), XtraForm)
 
-            CType(aForm, Form).MdiParent = fParentForm
-            CType(aForm, Control).Show()
+            aForm.MdiParent = fParentForm
+            aForm.Show()
         Catch ex As NullReferenceException
             MessageBox.Show("Invalid Form name. Please note that Form names are case sensitive.", _
            "Form not found")
@@ -51,26 +50,26 @@ Public Class SmartLib
     Public Shared Sub CloseAllMDI(ByVal fParentForm As XtraForm)
         ' MdiChildren returns an array, so closing forms inside the loop does not change what
         ' is iterated. A child that cancels its own closing stays open.
-        For Each Item As XtraForm In CType(fParentForm, Form).MdiChildren
-            CType(Item, Form).Close()
+        For Each Item As XtraForm In fParentForm.MdiChildren
+            Item.Close()
         Next
     End Sub
 
     Public Shared Sub MinimizeAllMDI(ByVal fParentForm As XtraForm)
-        For Each Item As XtraForm In CType(fParentForm, Form).MdiChildren
-            CType(Item, Form).WindowState = FormWindowState.Minimized
+        For Each Item As XtraForm In fParentForm.MdiChildren
+            Item.WindowState = FormWindowState.Minimized
         Next
     End Sub
 
     Public Shared Sub MaximizeAllMDI(ByVal fParentForm As XtraForm)
-        For Each Item As XtraForm In CType(fParentForm, Form).MdiChildren
-            CType(Item, Form).WindowState = FormWindowState.Maximized
+        For Each Item As XtraForm In fParentForm.MdiChildren
+            Item.WindowState = FormWindowState.Maximized
         Next
     End Sub
 
     Public Shared Sub RestoreAllMDI(ByVal fParentForm As XtraForm)
-        For Each Item As XtraForm In CType(fParentForm, Form).MdiChildren
-            CType(Item, Form).WindowState = FormWindowState.Normal
+        For Each Item As XtraForm In fParentForm.MdiChildren
+            Item.WindowState = FormWindowState.Normal
         Next
     End Sub
 
@@ -80,10 +79,9 @@ Public Class SmartLib
     ''' </summary>
     Public Shared Sub CallFormAsDialog(ByVal strFormName As String)
         Try
-            Dim asm As System.Reflection.Assembly = Reflection.Assembly.GetExecutingAssembly()
-            Dim aForm As XtraForm = CType(asm.CreateInstance(strFormName, True), XtraForm)
+            Dim aForm As XtraForm = CType(Reflection.Assembly.GetExecutingAssembly().CreateInstance(strFormName, True), XtraForm)
 
-            CType(aForm, Form).ShowDialog()
+            aForm.ShowDialog()
         Catch ex As NullReferenceException
             MessageBox.Show("Invalid Form name. Please note that Form names are case sensitive.", _
            "Form not found")

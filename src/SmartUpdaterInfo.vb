@@ -107,7 +107,7 @@ Public Class SmartUpdaterInfo
       System.Diagnostics.Process.Start(SmartUpdaterInfo.SmartUpdaterPath, Instance().getProgramCommand)
     Catch ex As Exception
       Try
-        If (SmartServerEmbeddedDB.Instance().retrieveSmartUpdaterPath().ToString() = String.Empty) Then
+        If SmartServerEmbeddedDB.Instance().retrieveSmartUpdaterPath() = String.Empty Then
           UpdateSmartUpdaterPath()
         Else
           ' If the saved path no longer starts, the catch below asks the user again.
@@ -134,8 +134,7 @@ Public Class SmartUpdaterInfo
       If openFileDialog.ShowDialog() = DialogResult.OK Then
         ' Only the file name is checked, and the folder may be anywhere. Cancel saves and starts
         ' nothing.
-        Dim condition As Boolean = (openFileDialog.SafeFileName = "SmartUpdater.exe")
-        If (condition) Then
+        If openFileDialog.SafeFileName = "SmartUpdater.exe" Then
           ' Saved before starting, so the path is kept even if the start fails.
           SmartServerEmbeddedDB.Instance().UpdateSmartUpdaterPath(openFileDialog.FileName)
           System.Diagnostics.Process.Start(openFileDialog.FileName, Instance().getProgramCommand())

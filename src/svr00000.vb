@@ -20,8 +20,7 @@ Partial Public Class svr00000
 
         ' Only the UI culture is fixed. CurrentCulture stays on the machine setting, so date
         ' and number formatting follow the OS.
-        Dim cultureName As String = "en-US"
-        Thread.CurrentThread.CurrentUICulture = New CultureInfo(cultureName)
+        Thread.CurrentThread.CurrentUICulture = New CultureInfo("en-US")
 
         Application.Run(New svr00000())
 

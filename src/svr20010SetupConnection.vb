@@ -10,37 +10,19 @@ Public Class svr20010SetupConnection
         ' "Server.daConnections".
         Dim daConfig As New SmartDaConnection(String.Format("{0}\{1}{2}", My.Application.Info.DirectoryPath, My.Application.Info.AssemblyName, _
                                                             ".daConnections"))
-        Dim objMe As System.Collections.IEnumerator
-        Dim dtrwMe As System.Data.DataRow
-
-        Dim objMe2 As System.Collections.IEnumerator
-        Dim dtrwMe2 As System.Data.DataRow
-
         ' Both tables are emptied first so a reload replaces any unsaved edits instead of adding
         ' to them. A duplicate Name from the file would break the unique constraint on
         ' ConnectionDetail while importing.
         dsMaster.Tables("ConnectionMaster").Rows.Clear()
         dsMaster.Tables("ConnectionDetail").Rows.Clear()
 
-        Try
-            objMe = daConfig.DtMaster.Rows.GetEnumerator
-            While objMe.MoveNext
-                dtrwMe = CType(objMe.Current, System.Data.DataRow)
-                dsMaster.Tables("ConnectionMaster").ImportRow(dtrwMe)
-            End While
-        Finally
-            If TypeOf objMe Is System.IDisposable Then DirectCast(objMe, System.IDisposable).Dispose()
-        End Try
+        For Each dtrwMe As DataRow In daConfig.DtMaster.Rows
+            dsMaster.Tables("ConnectionMaster").ImportRow(dtrwMe)
+        Next
 
-        Try
-            objMe2 = daConfig.DtConnection.Rows.GetEnumerator
-            While objMe2.MoveNext
-                dtrwMe2 = CType(objMe2.Current, System.Data.DataRow)
-                dsMaster.Tables("ConnectionDetail").ImportRow(dtrwMe2)
-            End While
-        Finally
-            If TypeOf objMe2 Is System.IDisposable Then DirectCast(objMe2, System.IDisposable).Dispose()
-        End Try
+        For Each dtrwMe2 As DataRow In daConfig.DtConnection.Rows
+            dsMaster.Tables("ConnectionDetail").ImportRow(dtrwMe2)
+        Next
 
         txtPort.Text = SmartIBank.SmartServerEmbeddedDB.Instance.ServerPort
     End Sub

@@ -12,9 +12,9 @@ Namespace SmartIMSLibrary
     Public Shared Sub Invoke_CustomSQLGetData(ByVal __Instance As RemObjects.SDK.IROService, ByVal __Message As RemObjects.SDK.IMessage, ByVal __ServerChannelInfo As RemObjects.SDK.Server.IServerChannelInfo, ByRef __oResponseOptions As RemObjects.SDK.Server.ResponseOptions)
       Dim __Disposables As New RemObjects.SDK.ObjectDisposer(1)
       Try
-        Dim aSQLText As String = DirectCast(__Message.ReadUtf8String("aSQLText"),String)
-        Dim aIncludeSchema As Boolean = DirectCast(__Message.ReadBoolean("aIncludeSchema"),Boolean)
-        Dim aMaxRecords As Int32 = DirectCast(__Message.ReadInt32("aMaxRecords"),Int32)
+        Dim aSQLText As String = __Message.ReadUtf8String("aSQLText")
+        Dim aIncludeSchema As Boolean = __Message.ReadBoolean("aIncludeSchema")
+        Dim aMaxRecords As Int32 = __Message.ReadInt32("aMaxRecords")
     
         Dim __Result As RemObjects.SDK.Types.Binary = DirectCast(__Instance, ISmartIMSService).CustomSQLGetData(aSQLText, aIncludeSchema, aMaxRecords)
         __Disposables.Add(__Result)  
@@ -30,9 +30,9 @@ Namespace SmartIMSLibrary
     Public Shared Sub Invoke_CompressDataToFile(ByVal __Instance As RemObjects.SDK.IROService, ByVal __Message As RemObjects.SDK.IMessage, ByVal __ServerChannelInfo As RemObjects.SDK.Server.IServerChannelInfo, ByRef __oResponseOptions As RemObjects.SDK.Server.ResponseOptions)
         
         Dim __Result As Boolean
-        Dim aSQLText As String = DirectCast(__Message.ReadUtf8String("aSQLText"),String)
-        Dim aFileName As String = DirectCast(__Message.ReadAnsiString("aFileName"),String)
-        Dim aConnectionString As String = DirectCast(__Message.ReadAnsiString("aConnectionString"),String)
+        Dim aSQLText As String = __Message.ReadUtf8String("aSQLText")
+        Dim aFileName As String = __Message.ReadAnsiString("aFileName")
+        Dim aConnectionString As String = __Message.ReadAnsiString("aConnectionString")
         __Result = DirectCast(__Instance, ISmartIMSService).CompressDataToFile(aSQLText, aFileName, aConnectionString)
         __Message.InitializeResponseMessage(__ServerChannelInfo, "SmartIMSLibrary", "SmartIMSService", "CompressDataToFileResponse")
         __Message.WriteBoolean("Result", __Result)
@@ -44,10 +44,10 @@ Namespace SmartIMSLibrary
     Public Shared Sub Invoke_CompressDataToRecord(ByVal __Instance As RemObjects.SDK.IROService, ByVal __Message As RemObjects.SDK.IMessage, ByVal __ServerChannelInfo As RemObjects.SDK.Server.IServerChannelInfo, ByRef __oResponseOptions As RemObjects.SDK.Server.ResponseOptions)
         
         Dim __Result As Boolean
-        Dim aSQLText As String = DirectCast(__Message.ReadUtf8String("aSQLText"),String)
-        Dim aFileName As String = DirectCast(__Message.ReadAnsiString("aFileName"),String)
-        Dim aFileSource As String = DirectCast(__Message.ReadAnsiString("aFileSource"),String)
-        Dim aConnectionString As String = DirectCast(__Message.ReadAnsiString("aConnectionString"),String)
+        Dim aSQLText As String = __Message.ReadUtf8String("aSQLText")
+        Dim aFileName As String = __Message.ReadAnsiString("aFileName")
+        Dim aFileSource As String = __Message.ReadAnsiString("aFileSource")
+        Dim aConnectionString As String = __Message.ReadAnsiString("aConnectionString")
         __Result = DirectCast(__Instance, ISmartIMSService).CompressDataToRecord(aSQLText, aFileName, aFileSource, aConnectionString)
         __Message.InitializeResponseMessage(__ServerChannelInfo, "SmartIMSLibrary", "SmartIMSService", "CompressDataToRecordResponse")
         __Message.WriteBoolean("Result", __Result)
@@ -59,7 +59,7 @@ Namespace SmartIMSLibrary
     Public Shared Sub Invoke_CustomSQLExecuteCommand(ByVal __Instance As RemObjects.SDK.IROService, ByVal __Message As RemObjects.SDK.IMessage, ByVal __ServerChannelInfo As RemObjects.SDK.Server.IServerChannelInfo, ByRef __oResponseOptions As RemObjects.SDK.Server.ResponseOptions)
         
         Dim __Result As Integer
-        Dim aSQLText As String = DirectCast(__Message.ReadUtf8String("aSQLText"),String)
+        Dim aSQLText As String = __Message.ReadUtf8String("aSQLText")
         __Result = DirectCast(__Instance, ISmartIMSService).CustomSQLExecuteCommand(aSQLText)
         __Message.InitializeResponseMessage(__ServerChannelInfo, "SmartIMSLibrary", "SmartIMSService", "CustomSQLExecuteCommandResponse")
         __Message.WriteInt32("Result", __Result)
@@ -86,9 +86,9 @@ Namespace SmartIMSLibrary
     Public Shared Sub Invoke_DownloadFilePart(ByVal __Instance As RemObjects.SDK.IROService, ByVal __Message As RemObjects.SDK.IMessage, ByVal __ServerChannelInfo As RemObjects.SDK.Server.IServerChannelInfo, ByRef __oResponseOptions As RemObjects.SDK.Server.ResponseOptions)
       Dim __Disposables As New RemObjects.SDK.ObjectDisposer(1)
       Try
-        Dim FileName As String = DirectCast(__Message.ReadAnsiString("FileName"),String)
-        Dim PartNo As Integer = DirectCast(__Message.ReadInt32("PartNo"),Integer)
-        Dim PartSize As Integer = DirectCast(__Message.ReadInt32("PartSize"),Integer)
+        Dim FileName As String = __Message.ReadAnsiString("FileName")
+        Dim PartNo As Integer = __Message.ReadInt32("PartNo")
+        Dim PartSize As Integer = __Message.ReadInt32("PartSize")
     
         Dim __Result As RemObjects.SDK.Types.Binary = DirectCast(__Instance, ISmartIMSService).DownloadFilePart(FileName, PartNo, PartSize)
         __Disposables.Add(__Result)  
@@ -104,7 +104,7 @@ Namespace SmartIMSLibrary
     Public Shared Sub Invoke_DownloadFile(ByVal __Instance As RemObjects.SDK.IROService, ByVal __Message As RemObjects.SDK.IMessage, ByVal __ServerChannelInfo As RemObjects.SDK.Server.IServerChannelInfo, ByRef __oResponseOptions As RemObjects.SDK.Server.ResponseOptions)
       Dim __Disposables As New RemObjects.SDK.ObjectDisposer(1)
       Try
-        Dim FileName As String = DirectCast(__Message.ReadAnsiString("FileName"),String)
+        Dim FileName As String = __Message.ReadAnsiString("FileName")
     
         Dim __Result As RemObjects.SDK.Types.Binary = DirectCast(__Instance, ISmartIMSService).DownloadFile(FileName)
         __Disposables.Add(__Result)  
@@ -119,7 +119,7 @@ Namespace SmartIMSLibrary
     
     Public Shared Sub Invoke_RemoveFile(ByVal __Instance As RemObjects.SDK.IROService, ByVal __Message As RemObjects.SDK.IMessage, ByVal __ServerChannelInfo As RemObjects.SDK.Server.IServerChannelInfo, ByRef __oResponseOptions As RemObjects.SDK.Server.ResponseOptions)
         
-        Dim FileName As String = DirectCast(__Message.ReadAnsiString("FileName"),String)
+        Dim FileName As String = __Message.ReadAnsiString("FileName")
         DirectCast(__Instance, ISmartIMSService).RemoveFile(FileName)
         __Message.InitializeResponseMessage(__ServerChannelInfo, "SmartIMSLibrary", "SmartIMSService", "RemoveFileResponse")
         __Message.FinalizeMessage()
@@ -464,7 +464,7 @@ Namespace SmartIMSLibrary
     
     Public Shared Sub Invoke_SendRequestForApproval(ByVal __Instance As RemObjects.SDK.IROService, ByVal __Message As RemObjects.SDK.IMessage, ByVal __ServerChannelInfo As RemObjects.SDK.Server.IServerChannelInfo, ByRef __oResponseOptions As RemObjects.SDK.Server.ResponseOptions)
         
-        Dim aTransactionID As String = DirectCast(__Message.ReadWideString("aTransactionID"),String)
+        Dim aTransactionID As String = __Message.ReadWideString("aTransactionID")
         DirectCast(__Instance, ISmartIMSService).SendRequestForApproval(aTransactionID)
         __Message.InitializeResponseMessage(__ServerChannelInfo, "SmartIMSLibrary", "SmartIMSService", "SendRequestForApprovalResponse")
         __Message.FinalizeMessage()
@@ -474,7 +474,7 @@ Namespace SmartIMSLibrary
     
     Public Shared Sub Invoke_SendRespondForApproval(ByVal __Instance As RemObjects.SDK.IROService, ByVal __Message As RemObjects.SDK.IMessage, ByVal __ServerChannelInfo As RemObjects.SDK.Server.IServerChannelInfo, ByRef __oResponseOptions As RemObjects.SDK.Server.ResponseOptions)
         
-        Dim aTransactionID As String = DirectCast(__Message.ReadWideString("aTransactionID"),String)
+        Dim aTransactionID As String = __Message.ReadWideString("aTransactionID")
         DirectCast(__Instance, ISmartIMSService).SendRespondForApproval(aTransactionID)
         __Message.InitializeResponseMessage(__ServerChannelInfo, "SmartIMSLibrary", "SmartIMSService", "SendRespondForApprovalResponse")
         __Message.FinalizeMessage()
