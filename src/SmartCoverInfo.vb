@@ -26,8 +26,8 @@ Public Class SmartCoverInfo
         txtCoverDaysToExpire.EditValue = Cover.CoverDaysToExpire
         txtCoverYearVersion.EditValue = Cover.CoverYearVersion
 
-        ' Version text is fixed here, not read from the licence info.
-        txtProductVersion.Text = String.Format("{0} {1} Build {2}", "Smart i-Bank Server Socket", "2015.1", "0001")
+        ' Version text is the product's own, not read from the licence info.
+        txtProductVersion.Text = String.Format("{0} {1} Build {2}", SmartUpdaterInfo.ProductName, SmartUpdaterInfo.ProductVersion, SmartUpdaterInfo.ProductBuild)
 
         '//DISPLAY SERVICE PROVIDER INFO
         txtServiceProviderName.EditValue = Cover.ServiceProviderName

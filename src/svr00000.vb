@@ -62,7 +62,7 @@ Partial Public Class svr00000
         ' -------------------------------------------------
         ' Display Application Version
         ' -------------------------------------------------
-        Me.Text = String.Format("{0} {1} Build {2}", "Smart i-Bank Server Socket", "2015.1", "0001")
+        Me.Text = String.Format("{0} {1} Build {2}", SmartUpdaterInfo.ProductName, SmartUpdaterInfo.ProductVersion, SmartUpdaterInfo.ProductBuild)
         ' ------------------------------------------------
         ' Unified code for Server Application Initialization
         ' ------------------------------------------------

@@ -470,7 +470,7 @@ Public Class SmartIMSService
 #End Region
 
   Public Function GetSystemVersion() As String Implements ISmartIMSService.GetSystemVersion
-    Return String.Format("{0} Build {1}", "2015.1", "0001")
+    Return String.Format("{0} Build {1}", SmartUpdaterInfo.ProductVersion, SmartUpdaterInfo.ProductBuild)
   End Function
 
 End Class
