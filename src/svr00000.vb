@@ -241,7 +241,7 @@ Partial Public Class svr00000
     End Sub
 
     Private Sub biRestartApplication_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles biRestartApplication.ItemClick
-        RetartApplication()
+        RestartApplication()
     End Sub
 
     Private Sub biConnectionStop_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles biConnectionStop.ItemClick
@@ -333,7 +333,7 @@ Partial Public Class svr00000
         ' restart.
         lcReader.AgentRegisterLicense()
         If MessageBox.Show(String.Format("Activation will be effective after restart of the program.{0}{1}Do you want to restart the program now?", vbCrLf, vbCrLf), "License Activation", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
-            RetartApplication()
+            RestartApplication()
         End If
 
     End Sub
@@ -351,7 +351,7 @@ Partial Public Class svr00000
                 lcReader.AgentDeactivateLicense()
                 lcReader.FindLicenseByName("i-Bank")
                 If MessageBox.Show(String.Format("De-Activation will be effective after restart of the program.{0}{1} Do you want to restart now?", vbCrLf, vbCrLf), "License De-Activation", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
-                    RetartApplication()
+                    RestartApplication()
                 End If
             End If
         Else
@@ -363,7 +363,7 @@ Partial Public Class svr00000
     ''' The channel is closed before the restart so the new instance can open the same port in
     ''' its own Load.
     ''' </summary>
-    Private Sub RetartApplication()
+    Private Sub RestartApplication()
         serverChannel.Close()
 
         Application.Restart()

@@ -279,12 +279,12 @@ Public Class SmartIMSService
     ValidateCompressSQL(SQL, ConnectionString)
     Dim myConnection As New SqlConnection()
     myConnection.ConnectionString = ConnectionString
-    Dim myCommand As New SqlDataAdapter(SQL, myConnection)
+    Dim myAdapter As New SqlDataAdapter(SQL, myConnection)
     Dim RemoteDataset As New DataSet("RemoteData")
     CompressDataToFile = False
     Try
       RemoteDataset.Tables.Add("UserData")
-      myCommand.Fill(RemoteDataset, "UserData")
+      myAdapter.Fill(RemoteDataset, "UserData")
       If Not IO.Directory.Exists(FDataSyncFolder) Then
         IO.Directory.CreateDirectory(FDataSyncFolder)
       End If
@@ -309,12 +309,12 @@ Public Class SmartIMSService
     ValidateCompressSQL(SQL, ConnectionString)
     Dim myConnection As New SqlConnection()
     myConnection.ConnectionString = ConnectionString
-    Dim myCommand As New SqlDataAdapter(SQL, myConnection)
+    Dim myAdapter As New SqlDataAdapter(SQL, myConnection)
     CompressDataToRecord = False
     Try
       Using RemoteDataset As New DataSet("RemoteData")
         RemoteDataset.Tables.Add("UserData")
-        myCommand.Fill(RemoteDataset, "UserData")
+        myAdapter.Fill(RemoteDataset, "UserData")
         Dim SerializerFileForm As New SerializeFileForm()
         SerializerFileForm.RemoteDataset = RemoteDataset
 
@@ -427,14 +427,13 @@ Public Class SmartIMSService
   Public Overridable Function GetFileList() As TFileInfo() Implements ISmartIMSService.GetFileList
     ' The folder is made by the first compress to file; until then there are no files.
     If Not IO.Directory.Exists(FDataSyncFolder) Then Return New TFileInfo() {}
-    Dim x As IO.FileInfo() = New IO.DirectoryInfo(FDataSyncFolder).GetFiles("*.*")
-    Dim c As Integer = x.GetLength(0)
-    Dim m_FileInfo(c - 1) As TFileInfo
-    For i As Integer = 0 To c - 1
+    Dim files As IO.FileInfo() = New IO.DirectoryInfo(FDataSyncFolder).GetFiles("*.*")
+    Dim m_FileInfo(files.Length - 1) As TFileInfo
+    For i As Integer = 0 To files.Length - 1
       m_FileInfo(i) = New TFileInfo
-      m_FileInfo(i).TypeName = x(i).Extension
-      m_FileInfo(i).FileName = x(i).Name
-      m_FileInfo(i).Size = CInt(x(i).Length)
+      m_FileInfo(i).TypeName = files(i).Extension
+      m_FileInfo(i).FileName = files(i).Name
+      m_FileInfo(i).Size = CInt(files(i).Length)
     Next i
     Return m_FileInfo
   End Function
