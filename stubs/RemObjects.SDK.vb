@@ -670,6 +670,8 @@ Namespace RemObjects.SDK.Server
                     response.ContentType = CType(dispatcher.Message, BinMessage).ContentType
                     response.OutputStream.Write(body, 0, body.Length)
                 End If
+            Catch ex As ObjectDisposedException
+                ' The listener has already answered this request itself (411 without a length).
             Catch ex As Exception
                 response.StatusCode = 500
             Finally
